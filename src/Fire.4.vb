@@ -21,12 +21,6 @@ Partial Public Class Fire
 
 #Region " Windows 32 API "
 
-	''' <summary>
-	''' Milliseconds since Windows started. The counter wraps at 2^32, which shows up here as a
-	''' negative Integer.
-	''' </summary>
-	Private Declare Function timeGetTime Lib "winmm.dll" Alias "timeGetTime" () As Integer
-
 #End Region
 
 #Region " Objects "

@@ -6,21 +6,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Partial Public Class Fire
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function GetWindowThreadProcessId Lib "user32" _
-      (ByVal hWnd As Integer, ByRef lpdwProcessId As Integer) As Integer
-
-    Private Declare Function OpenProcess Lib "kernel32" _
-       (ByVal dwDesiredAccess As Integer, _
-        ByVal bInheritHandle As Integer, _
-        ByVal dwProcessId As Integer) As Integer
-
-    Private Declare Function CloseHandle Lib "kernel32" _
-      (ByVal hObject As Integer) As Integer
-
-    Private Declare Function SetPriorityClass Lib "kernel32" _
-      (ByVal hProcess As Integer, _
-       ByVal dwPriorityClass As Integer) As Integer
-
     Public Function SupMep(ByVal verbsuf As String) As Boolean
         Dim name2 As String
         ' Each handler returns True for a verb it knows and False otherwise, so the caller can try
@@ -171,7 +156,7 @@ L9:     If Erring(Err.Number, Err.Source & "/MEP Support/" & verbsuf, Err.Descri
         Exit Function
 L9:     If Erring(Err.Number, Err.Source & "/Time Support/" & verbsuf, Err.Description) Then Resume Next
     End Function
-    Private Function UrlEncode( _
+    Friend Function UrlEncode( _
          ByRef StringToEncode As String, _
          Optional ByRef UsePlusRatherThanHexForSpace As Boolean = False _
       ) As String

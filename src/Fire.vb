@@ -142,14 +142,43 @@
     ''' The millisecond count wraps to zero after about 49.7 days. Any difference between two
     ''' readings must allow for that wrap.
     ''' </summary>
-    Private Declare Function timeGetTime Lib "winmm.dll" () As Integer
-    Private Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hWnd As Integer, ByRef lpdwProcessId As Integer) As Integer
+    Private Function timeGetTime() As Integer
+        ' Managed in place of winmm's timeGetTime, which does not load under Mono: milliseconds
+        ' since the system started, wrapping the same way.
+        Return Environment.TickCount
+    End Function
+    Private Function GetWindowThreadProcessId(ByVal hWnd As Integer, ByRef lpdwProcessId As Integer) As Integer
+        ' Only this program's own windows can be told apart here; another handle gives process 0.
+        lpdwProcessId = 0
+        If Control.FromHandle(New IntPtr(hWnd)) Is Nothing Then Return 0
+        lpdwProcessId = GetCurrentProcessId()
+        Return 1
+    End Function
     ''' <summary>
     ''' The returned handle stays open until it is passed to CloseHandle. A return of zero means the
     ''' open failed.
     ''' </summary>
-    Private Declare Function OpenProcess Lib "kernel32" (ByVal dwDesiredAccess As Integer, ByVal bInheritHandle As Integer, ByVal dwProcessId As Integer) As Integer
-    Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Integer) As Integer
-    Private Declare Function GetCurrentProcessId Lib "kernel32" () As Integer
-    Private Declare Function SetPriorityClass Lib "kernel32" (ByVal hProcess As Integer, ByVal dwPriorityClass As Integer) As Integer
+    Private Function OpenProcess(ByVal dwDesiredAccess As Integer, ByVal bInheritHandle As Integer, ByVal dwProcessId As Integer) As Integer
+        ' The process id serves as the handle.
+        Try
+            Return Process.GetProcessById(dwProcessId).Id
+        Catch
+            Return 0
+        End Try
+    End Function
+    Private Function CloseHandle(ByVal hObject As Integer) As Integer
+        Return 1
+    End Function
+    Private Function GetCurrentProcessId() As Integer
+        Return Process.GetCurrentProcess.Id
+    End Function
+    Private Function SetPriorityClass(ByVal hProcess As Integer, ByVal dwPriorityClass As Integer) As Integer
+        ' The Win32 priority-class numbers are those of ProcessPriorityClass.
+        Try
+            Process.GetProcessById(hProcess).PriorityClass = CType(dwPriorityClass, ProcessPriorityClass)
+            Return 1
+        Catch
+            Return 0
+        End Try
+    End Function
 End Class

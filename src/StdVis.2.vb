@@ -5,19 +5,6 @@ Imports Microsoft.VisualBasic.Compatibility
 Imports VB = Microsoft.VisualBasic
 Partial Public Class StdVis
 	Inherits System.Windows.Forms.Form
-	''' <summary>
-	''' Each mask is a single distinct bit, so masks can be combined with Or without clashing. The
-	''' "s" suffix makes these Short literals, which widen to Integer unchanged.
-	''' </summary>
-	Const VUMASK_ZOOM As Integer = &H200s
-	Const VUMASK_SCROLL As Integer = &H800s
-	Const VUMASK_RGNCHANGE As Integer = &H2000s
-	Const VUMASK_RUBBER As Integer = &H4000s
-	Const VUMASK_LMUP As Integer = &H400000
-	Const VUMASK_LITEM As Integer = &H800000
-	Const VUMASK_LSCROLL As Integer = &H1000000
-	Const VUMASK_TWAINF As Integer = &H20000000
-
 	Private Sub VUALT_RgnChange(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles VUALT.RgnChange
 		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_RGNCHANGE, "Region", CStr(VUALT.Tag), 126, 0, 0, 0, 0)
 	End Sub

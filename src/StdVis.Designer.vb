@@ -245,8 +245,15 @@ Partial Class StdVis
   Private HiMouY As Double
   Private lpHit As System.Drawing.Point
 
-  Private Declare Function GetCursorPos Lib "user32" (ByRef lpPoint As System.Drawing.Point) As Integer
-  Private Declare Function ScreenToClient Lib "user32" (ByVal hwnd As Integer, ByRef lpPoint As System.Drawing.Point) As Integer
+  ' Managed in place of the user32 calls, which do not load under Mono.
+  Private Function GetCursorPos(ByRef lpPoint As System.Drawing.Point) As Integer
+    lpPoint = System.Windows.Forms.Cursor.Position
+    Return 1
+  End Function
+  Private Function ScreenToClient(ByVal hwnd As Integer, ByRef lpPoint As System.Drawing.Point) As Integer
+    lpPoint = System.Windows.Forms.Control.FromHandle(New IntPtr(hwnd)).PointToClient(lpPoint)
+    Return 1
+  End Function
 
   <System.Diagnostics.DebuggerNonUserCode()> _
   Public Sub New()
