@@ -142,7 +142,20 @@ Partial Public Class Fire
 		
 	End Sub
 	Private Sub ValueEnum(ByVal valstr As String, ByVal dovals As Boolean, ByVal donumer As Boolean, ByVal seekf As String)
-		
+		' For each pool value whose name begins with valstr and whose value holds seekf (any value
+		' when seekf is empty), pushes its value and/or its pool number; then the count found.
+		Dim vidx As Integer
+		Dim found As Integer = 0
+		For vidx = 1 To valPool.ListCount - 1
+			string4 = CheckNull(valPool.Node(vidx).Values.Item("_Name").Value)
+			string5 = CheckNull(valPool.Node(vidx).Values.Item("_Value").Value)
+			If Len(string4) > 0 And VB.Left(string4, Len(valstr)) = valstr And (Len(seekf) = 0 Or InStr(string5, seekf) > 0) Then
+				If dovals Then PushObject(string5)
+				If donumer Then PushObject(vidx)
+				found = found + 1
+			End If
+		Next vidx
+		PushObject(found)
 	End Sub
 	Public Function GetMethod(ByVal gmeth As String) As Long
 		Dim vidx As Long

@@ -19,7 +19,7 @@ Partial Public Class StdVis
 		Dim biClrUsed As Integer
 		Dim biClrImportant As Integer
 	End Structure
-	Private Structure MouReport
+	Public Structure MouReport
 		Dim MouOwner As String
 		Dim MouTag As String
 		Dim MouX As Double
