@@ -1,0 +1,332 @@
+' Stand-in for the MaqZip zip ActiveX control (namespaces AxBWZipCompress303 and
+' BWZipCompress303) that Fire hosts as MaqZip1 and drives through the Zip. verbs (ActZip in
+' Fire.8.vb, the ZipFileInformation handler in Fire.9.vb). It is not the maker's control: it is a
+' small replacement written from those callers, doing the work with System.IO.Compression.
+'
+' ZipCompress(pathname, srcname, zipname, destname, options)
+'   Puts the files matching the mask srcname ("" = all) found in the folder pathname into the
+'   archive zipname, under the folder destname inside the archive ("" = its root). An archive
+'   that exists already is updated: entries of the same name are replaced, the others kept.
+'   options: "R" also takes the matching files of pathname's subfolders, keeping their relative
+'   folders.
+' ZipUncompress(zipname, srcname, destname, options)
+'   Extracts the entries selected by the mask srcname ("" = all; a mask with a folder separator
+'   is matched against the whole entry name, else against the entry's file name) into the folder
+'   destname, keeping the entries' folders and overwriting files. options: no flags.
+' GetZipInfo(zipname)
+'   Raises ZipFileInformation once per entry and sets NumberOfFiles, TotalUncompressedSize and
+'   TotalCompressedSize.
+' Each returns a ZipResult code (0 = done). A missing archive raises error 53.
+' CancelOperation, PauseExecution and ResumeExecution act on a running operation (reached from an
+' event handler, or a timer while paused); each new operation starts unpaused and uncancelled.
+' Status() gives a ZipStatus. CPUBoost non-zero raises the thread's priority while one runs.
+
+Imports System.IO
+Imports System.IO.Compression
+
+Namespace BWZipCompress303
+
+    ''' <summary>Result codes of ZipCompress, ZipUncompress and GetZipInfo.</summary>
+    Public Enum ZipResult
+        Done = 0
+        ''' <summary>No file or entry matched the mask.</summary>
+        NothingMatched = 1
+        ''' <summary>CancelOperation stopped the operation.</summary>
+        Cancelled = 2
+    End Enum
+
+    ''' <summary>What Status() reports.</summary>
+    Public Enum ZipStatus
+        Idle = 0
+        Busy = 1
+        Paused = 2
+        Cancelled = 3
+    End Enum
+
+End Namespace
+
+Namespace AxBWZipCompress303
+
+    ''' <summary>Arguments of the ZipFileInformation event: one archive entry.</summary>
+    Public Class __MaqZip_ZipFileInformationEvent
+        Inherits EventArgs
+        Public filename As String
+        Public zipMonth As Short
+        Public zipDay As Short
+        Public zipYear As Short
+        Public zipHour As Short
+        Public zipMinute As Short
+        Public zipSecond As Short
+        ''' <summary>CRC-32 of the entry's bytes, as an unsigned value.</summary>
+        Public zipCRC32 As Long
+        Public zipUncompressedSize As Long
+
+        Public Sub New(ByVal filename As String, ByVal stamp As Date, ByVal crc As Long, ByVal size As Long)
+            Me.filename = filename
+            zipMonth = CShort(stamp.Month)
+            zipDay = CShort(stamp.Day)
+            zipYear = CShort(stamp.Year)
+            zipHour = CShort(stamp.Hour)
+            zipMinute = CShort(stamp.Minute)
+            zipSecond = CShort(stamp.Second)
+            zipCRC32 = crc
+            zipUncompressedSize = size
+        End Sub
+    End Class
+
+    Public Delegate Sub __MaqZip_ZipFileInformationEventHandler(ByVal sender As Object, ByVal e As __MaqZip_ZipFileInformationEvent)
+
+    ''' <summary>
+    ''' The zip control placed on a form. It shows nothing at run time.
+    ''' </summary>
+    Public Class AxMaqZip
+        Inherits Control
+        Implements System.ComponentModel.ISupportInitialize
+
+        Public Event ZipFileInformation As __MaqZip_ZipFileInformationEventHandler
+
+        Private mState As BWZipCompress303.ZipStatus = BWZipCompress303.ZipStatus.Idle
+        Private mCancel As Boolean
+        Private mPause As Boolean
+        Private mBoost As Short
+        Private mBusy As Boolean
+        Private mPriority As Threading.ThreadPriority
+        Private mOcxState As AxHost.State
+        Private mFiles As Integer
+        Private mUncompressed As Long
+        Private mCompressed As Long
+        Private Shared CrcTable() As UInteger
+
+        Public Sub New()
+            Visible = False
+        End Sub
+
+        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
+
+        ''' <summary>Saved design-time state; kept as given.</summary>
+        Public Property OcxState() As AxHost.State
+            Get
+                Return mOcxState
+            End Get
+            Set(ByVal value As AxHost.State)
+                mOcxState = value
+            End Set
+        End Property
+
+        Public ReadOnly Property NumberOfFiles() As Integer
+            Get
+                Return mFiles
+            End Get
+        End Property
+
+        Public ReadOnly Property TotalUncompressedSize() As Long
+            Get
+                Return mUncompressed
+            End Get
+        End Property
+
+        Public ReadOnly Property TotalCompressedSize() As Long
+            Get
+                Return mCompressed
+            End Get
+        End Property
+
+        ''' <summary>Non-zero raises the thread's priority while an operation runs.</summary>
+        Public Property CPUBoost() As Short
+            Get
+                Return mBoost
+            End Get
+            Set(ByVal value As Short)
+                mBoost = value
+            End Set
+        End Property
+
+        Public Function Status() As BWZipCompress303.ZipStatus
+            Return mState
+        End Function
+
+        ''' <summary>Stops the running operation after the current entry.</summary>
+        Public Sub CancelOperation()
+            mCancel = True
+            mPause = False
+            mState = BWZipCompress303.ZipStatus.Cancelled
+        End Sub
+
+        ''' <summary>Holds the running operation before its next entry until resumed or cancelled.</summary>
+        Public Sub PauseExecution()
+            mPause = True
+            mState = BWZipCompress303.ZipStatus.Paused
+        End Sub
+
+        Public Sub ResumeExecution()
+            If mPause Then
+                mPause = False
+                mState = If(mBusy, BWZipCompress303.ZipStatus.Busy, BWZipCompress303.ZipStatus.Idle)
+            End If
+        End Sub
+
+        Private Sub StartWork()
+            mCancel = False
+            mPause = False
+            mBusy = True
+            mState = BWZipCompress303.ZipStatus.Busy
+            mPriority = Threading.Thread.CurrentThread.Priority
+            If mBoost <> 0 Then Threading.Thread.CurrentThread.Priority = Threading.ThreadPriority.AboveNormal
+        End Sub
+
+        Private Function EndWork(ByVal result As BWZipCompress303.ZipResult) As BWZipCompress303.ZipResult
+            Threading.Thread.CurrentThread.Priority = mPriority
+            mBusy = False
+            If mCancel Then
+                result = BWZipCompress303.ZipResult.Cancelled
+            Else
+                mState = BWZipCompress303.ZipStatus.Idle
+            End If
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' Called before each entry: waits while paused (letting the form's events run, so a
+        ''' resume can come), then tells whether the operation was cancelled.
+        ''' </summary>
+        Private Function Halted() As Boolean
+            Do While mPause And Not mCancel
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Return mCancel
+        End Function
+
+        Private Shared Function OpenExisting(ByVal zipname As String, ByVal mode As ZipArchiveMode) As ZipArchive
+            If Not IO.File.Exists(zipname) Then
+                Err.Raise(53, "MaqZip", "Zip archive not found: " & zipname)
+            End If
+            Return ZipFile.Open(zipname, mode)
+        End Function
+
+        Public Function ZipCompress(ByVal pathname As String, ByVal srcname As String, ByVal zipname As String, ByVal destname As String, ByVal options As String) As BWZipCompress303.ZipResult
+            Dim result As BWZipCompress303.ZipResult = BWZipCompress303.ZipResult.NothingMatched
+            Dim folder As String = If(pathname = "", ".", pathname)
+            Dim mask As String = If(srcname = "", "*", srcname)
+            Dim depth As SearchOption = If(InStr(options, "R", CompareMethod.Text) > 0, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly)
+            Dim files() As String = Directory.GetFiles(folder, mask, depth)
+            Dim prefix As String = (destname & "").Replace("\", "/")
+            If prefix <> "" And Not prefix.EndsWith("/") Then prefix &= "/"
+            Dim target As String = Path.GetFullPath(zipname)
+
+            StartWork()
+            Try
+                If files.Length > 0 Then
+                    Using archive As ZipArchive = ZipFile.Open(zipname, ZipArchiveMode.Update)
+                        For Each file As String In files
+                            If Halted() Then Exit For
+                            ' The archive does not go into itself when it lies in the folder.
+                            If String.Equals(Path.GetFullPath(file), target, StringComparison.OrdinalIgnoreCase) Then Continue For
+                            ' The found paths begin with the folder as given; the rest names the entry.
+                            Dim entryname As String = prefix & Replace(Replace(file.Substring(folder.Length), "\", "/"), Path.DirectorySeparatorChar, "/").TrimStart("/"c)
+                            Dim old As ZipArchiveEntry = archive.GetEntry(entryname)
+                            If old IsNot Nothing Then old.Delete()
+                            archive.CreateEntryFromFile(file, entryname)
+                            result = BWZipCompress303.ZipResult.Done
+                        Next
+                    End Using
+                End If
+            Finally
+                result = EndWork(result)
+            End Try
+            Return result
+        End Function
+
+        Public Function ZipUncompress(ByVal zipname As String, ByVal srcname As String, ByVal destname As String, ByVal options As String) As BWZipCompress303.ZipResult
+            Dim result As BWZipCompress303.ZipResult = BWZipCompress303.ZipResult.NothingMatched
+            Dim mask As String = If(srcname = "", "*", Replace(srcname, "\", "/"))
+            Dim whole As Boolean = InStr(mask, "/") > 0
+            Dim folder As String = Path.GetFullPath(If(destname = "", ".", destname))
+
+            Using archive As ZipArchive = OpenExisting(zipname, ZipArchiveMode.Read)
+                StartWork()
+                Try
+                    For Each entry As ZipArchiveEntry In archive.Entries
+                        If Halted() Then Exit For
+                        Dim tested As String = If(whole, entry.FullName, entry.Name)
+                        If entry.Name = "" And Not whole Then tested = entry.FullName
+                        If Not LCase(tested) Like LCase(mask) Then Continue For
+                        Dim outpath As String = Path.Combine(folder, Replace(entry.FullName, "/", Path.DirectorySeparatorChar))
+                        If entry.Name = "" Then
+                            ' A folder entry.
+                            Directory.CreateDirectory(outpath)
+                        Else
+                            Directory.CreateDirectory(Path.GetDirectoryName(outpath))
+                            entry.ExtractToFile(outpath, True)
+                        End If
+                        result = BWZipCompress303.ZipResult.Done
+                    Next
+                Finally
+                    result = EndWork(result)
+                End Try
+            End Using
+            Return result
+        End Function
+
+        Public Function GetZipInfo(ByVal zipname As String) As BWZipCompress303.ZipResult
+            Dim result As BWZipCompress303.ZipResult = BWZipCompress303.ZipResult.Done
+
+            Using archive As ZipArchive = OpenExisting(zipname, ZipArchiveMode.Read)
+                mFiles = 0
+                mUncompressed = 0
+                mCompressed = 0
+                StartWork()
+                Try
+                    For Each entry As ZipArchiveEntry In archive.Entries
+                        If Halted() Then Exit For
+                        mFiles += 1
+                        mUncompressed += entry.Length
+                        mCompressed += entry.CompressedLength
+                        RaiseEvent ZipFileInformation(Me, New __MaqZip_ZipFileInformationEvent(entry.FullName, entry.LastWriteTime.DateTime, Crc32(entry), entry.Length))
+                    Next
+                Finally
+                    result = EndWork(result)
+                End Try
+            End Using
+            Return result
+        End Function
+
+        ''' <summary>CRC-32 (the zip polynomial) over the entry's uncompressed bytes.</summary>
+        Private Shared Function Crc32(ByVal entry As ZipArchiveEntry) As Long
+            If CrcTable Is Nothing Then
+                Dim table(255) As UInteger
+                For n As Integer = 0 To 255
+                    Dim c As UInteger = CUInt(n)
+                    For k As Integer = 1 To 8
+                        If (c And 1UI) <> 0 Then
+                            c = &HEDB88320UI Xor (c >> 1)
+                        Else
+                            c >>= 1
+                        End If
+                    Next
+                    table(n) = c
+                Next
+                CrcTable = table
+            End If
+
+            Dim crc As UInteger = &HFFFFFFFFUI
+            Dim buffer(65535) As Byte
+            Using stream As Stream = entry.Open()
+                Dim count As Integer = stream.Read(buffer, 0, buffer.Length)
+                Do While count > 0
+                    For i As Integer = 0 To count - 1
+                        crc = CrcTable(CInt((crc Xor buffer(i)) And &HFFUI)) Xor (crc >> 8)
+                    Next
+                    count = stream.Read(buffer, 0, buffer.Length)
+                Loop
+            End Using
+            Return CLng(crc Xor &HFFFFFFFFUI)
+        End Function
+
+    End Class
+
+End Namespace
