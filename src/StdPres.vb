@@ -447,7 +447,7 @@ Public Class StdPres
           Case "Marks"
             long1 = PopLong()
             ' Pops the mark slot, then an image file path, then the tag for that slot.
-            trNodes.MarkPicture(long1) = New Bitmap(PopObject)
+            trNodes.MarkPicture(long1) = New Bitmap(CStr(PopObject))
             trNodes.MarkTag(long1) = PopObject()
           Case "MarkSeen"
             long1 = PopLong()
