@@ -21,7 +21,7 @@ Partial Public Class Fire
     ''' True unless an unknown verb is passed on to File.SupFile.
     ''' </summary>
     Private Function SupFilex(ByVal verbsuf As String) As Boolean
-        Dim tmpFile As Filing
+        Dim tmpFile As New Filing
         SupFilex = True
         On Error GoTo Errors
         Select Case verbsuf
@@ -70,12 +70,13 @@ Partial Public Class Fire
                             ' Names are sorted with TxLinear so DirNext returns them in a fixed
                             ' order, not the order the file system gives.
                             Array.Sort(tmpColl, TxSort)
-                            tmpFile.Ordinal = long3
+                            tmpFile.Ordinal = 1
                             tmpFile.Files = tmpColl
-                            FileTock.Add(tmpFile, "Fsck" & long1, Nothing)
+                            FileTock.Add(tmpFile, Socker(long3), Nothing)
                         End If
                     End If
                 End If
+                If tmpFile.Files Is Nothing Then long3 = 0 'nothing matched: only the handle 0 is pushed
                 If long3 > 0 Then
                     PushObject(FileSoct(long3).Files(FileSoct(long3).Ordinal - 1))
                 Else
@@ -120,7 +121,7 @@ Partial Public Class Fire
             Case "FileInput"
                 string4 = PopObject
                 long1 = FreeFile()
-                FileOpen(long1, string4, OpenMode.Input, OpenAccess.ReadWrite)
+                FileOpen(long1, string4, OpenMode.Input, OpenAccess.Read)
                 PushObject(long1)
             Case "FileLength"
                 long1 = PopLong
@@ -133,7 +134,7 @@ Partial Public Class Fire
             Case "FileOutput"
                 string4 = PopObject
                 long1 = FreeFile()
-                FileOpen(long1, string4, OpenMode.Output, OpenAccess.ReadWrite)
+                FileOpen(long1, string4, OpenMode.Output, OpenAccess.Write)
                 PushObject(long1)
             Case "FileRead"
                 long2 = PopLong                                     'Channel number
