@@ -1288,6 +1288,7 @@ Namespace AxTListProLibCtl
 		''' </summary>
 		Public Function FindValue(ByVal text As String, ByVal flags As EFindFlags, ByVal first As Integer, ByVal last As Integer, ByVal valueName As String) As Integer
 			Dim f As List(Of TListNode) = Flat()
+			If text Is Nothing Then text = ""
 			If last < 0 OrElse last > f.Count - 1 Then last = f.Count - 1
 			For i As Integer = Math.Max(first, 0) To last
 				Dim v As TListValue = f(i).Values.Find(valueName)
