@@ -192,9 +192,11 @@ Module BasisB
     '€€ Call stack
 
     ''' <summary>
-    ''' Adds a record on top of the call stack; 2048 records at most.
+    ''' Adds a record on top of the call stack; 2048 records at most. The first record of a run
+    ''' after a failed one lets the failed run's records go.
     ''' </summary>
     Public Sub AddCall(ByVal level As Integer, ByVal verbed As String, ByVal positioned As Integer)
+        If LockC > 0 Then ClearCalls()
         If LastC >= UBound(ObjectsC) Then Err.Raise(-14, "Calls", "Call stack full")
         If RecordCountC = 0 Then FirstC = 1
         LastC = LastC + 1

@@ -6,35 +6,43 @@ Imports System.Threading
 ''' <summary>
 ''' Runs the program as it runs itself: Fire's default instance, shown (so Fire_Load sets the
 ''' engine up and its timers start the start script and the pump), on one thread with a message
-''' loop. Tests reach it through that thread.
+''' loop. Tests reach it through that thread. When a test has closed Fire (Exit), the next use
+''' starts a new one, as a new start of the program would.
 ''' </summary>
 Public Module Program
 
     Private Main As Robot.Fire
-    Private ReadOnly Ready As New ManualResetEvent(False)
+    Private Invoker As Control
     Private ReadOnly Starting As New Object
 
     Public ReadOnly Property Fire As Robot.Fire
         Get
             SyncLock Starting
-                If Main Is Nothing Then
-                    Dim ui As New Thread(AddressOf Pump) With {.IsBackground = True}
+                If Invoker Is Nothing Then
+                    Dim ready As New ManualResetEvent(False)
+                    Dim ui As New Thread(Sub()
+                                             Invoker = New Control
+                                             Invoker.CreateControl()
+                                             ready.Set()
+                                             Application.Run()
+                                         End Sub) With {.IsBackground = True}
                     ui.SetApartmentState(ApartmentState.STA)
                     ui.Start()
-                    Ready.WaitOne()
-                    WaitFor(Function() Robot.Deploy.ApplicPath <> "" AndAlso Main.GetValue("Imager") = Robot.Deploy.ApplicPath)
+                    ready.WaitOne()
+                End If
+                If Main Is Nothing OrElse Main.IsDisposed Then
+                    Robot.Deploy.MethIdx.Clear()
+                    Robot.Deploy.ValsIdx.Clear()
+                    Invoker.Invoke(Sub()
+                                       Main = Robot.My.MyProject.Forms.Fire
+                                       Main.Show()
+                                   End Sub)
+                    WaitFor(Function() Main.GetValue("Imager") = Robot.Deploy.ApplicPath)
                 End If
             End SyncLock
             Return Main
         End Get
     End Property
-
-    Private Sub Pump()
-        Main = Robot.My.MyProject.Forms.Fire
-        Main.Show()
-        Ready.Set()
-        Application.Run()
-    End Sub
 
     Public Function OnUi(Of T)(ByVal work As Func(Of T)) As T
         Return CType(Fire.Invoke(work), T)
@@ -78,7 +86,7 @@ Public Module Program
     Public Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 10000) As Boolean
         Dim until As Date = Now.AddMilliseconds(ms)
         Do
-            If CBool(Main.Invoke(condition)) Then Return True
+            If CBool(Invoker.Invoke(condition)) Then Return True
             Thread.Sleep(50)
         Loop While Now < until
         Return False

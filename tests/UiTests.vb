@@ -1,0 +1,53 @@
+Option Strict Off
+
+''' <summary>
+''' The Fire window's buttons and debug views.
+''' </summary>
+Public Class UiTests
+
+    <Fact>
+    Public Sub DoRunsTheEventBoxAndAFailureShowsTheErrorState()
+        Dim f As Robot.Fire = Program.Fire
+        OnUi(Sub()
+                 f.txtEvent.Text = "'done' !DoneBy"
+                 f.cmdDo.PerformClick()
+             End Sub)
+        Assert.Equal("done", OnUi(Function() f.GetValue("DoneBy")))
+        OnUi(Sub()
+                 f.txtEvent.Text = "'kept' { 'in' missingword } 1 )("
+                 f.cmdDo.PerformClick()
+             End Sub)
+        Assert.True(OnUi(Function() f.lblError.Visible And Not f.lblRunning.Visible))
+        Assert.Equal({"-11", "Not Interpret", "Could not interpret", " 'in' missingword ", "18"},
+                     OnUi(Function() {f.txtErrNumX.Text, f.txtErrTextX.Text, f.txtErrDescX.Text, f.txtVerbX.Text, f.txtPosX.Text}))
+        Assert.Equal("kept", OnUi(Function() f.listStackX.Items(0).SubItems(1).Text))
+        Assert.Equal("'kept' { 'in' missingword } 1 )(", OnUi(Function() f.listSeekX.Items(0).SubItems(1).Text))
+        OnUi(Sub() Robot.BasisB.DataStack.Clear())
+    End Sub
+
+    <Fact>
+    Public Sub DebugViewsPlaceTheCaret()
+        Dim f As Robot.Fire = Program.Fire
+        Assert.False(Runs("'a' !x { nosuch } 1 )( 'after'"))
+        OnUi(Sub()
+                 f.cmdWhereX.PerformClick()
+                 f.listSeekX.Items(0).Focused = True
+                 f.listSeekX.GetType().GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f.listSeekX, {EventArgs.Empty})
+                 f.cmdDoing.PerformClick()
+             End Sub)
+        Assert.Equal(OnUi(Function() CInt(f.txtPosX.Text)), OnUi(Function() f.txtVerbX.SelectionStart))
+        Assert.Equal("'a' !x { nosuch } 1 )( 'after'", OnUi(Function() f.txtCallX.Text))
+        Assert.Equal(Robot.BasisB.ObjectsC(1).Position, OnUi(Function() f.txtCallX.SelectionStart))
+        Assert.StartsWith("0 ", OnUi(Function() f.txtDoing.Text))
+    End Sub
+
+    <Fact>
+    Public Sub ExitClosesTheWindowAndLetsTheEngineGo()
+        Dim f As Robot.Fire = Program.Fire
+        OnUi(Sub() f.cmdExit.PerformClick())
+        Assert.True(WaitFor(Function() f.IsDisposed))
+        Assert.Null(Robot.BasisB.Stackr)
+        Assert.Equal({"again"}, Results("'again'"))
+    End Sub
+
+End Class
