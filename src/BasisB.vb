@@ -123,11 +123,12 @@ Module BasisB
     End Function
 
     ''' <summary>
-    ''' "" for Nothing or DBNull, otherwise the value's text.
+    ''' "" for Nothing or DBNull, otherwise the value's text (a window handle's number too).
     ''' </summary>
     Public Function CheckNull(ByVal checked As Object) As String
         If IsNothing(checked) OrElse IsDBNull(checked) Then Return ""
-        Return CStr(checked)
+        If TypeOf checked Is IConvertible Then Return CStr(checked)
+        Return checked.ToString()
     End Function
 
     ''' <summary>
