@@ -64,4 +64,16 @@ Public Class VerbTests
         Assert.Equal({"10", "20", "300", "200"}, Results("10 20 300 200 App.DimForm 0 App._Rect"))
     End Sub
 
+    <Fact>
+    Public Sub WindowVerbs()
+        Dim f As Robot.Fire = Program.Fire
+        Results("false current")
+        Assert.False(OnUi(Function() f.Visible))
+        Results("true current true monitor")
+        Assert.True(WaitFor(Function() f.Visible And f.txtCore.Text.StartsWith("Core: ")))
+        Assert.Equal({"1", "1", CStr(Screen.PrimaryScreen.Bounds.Width), CStr(Screen.PrimaryScreen.Bounds.Height)}, Results("false monitor dims"))
+        Results("1 'own' 2 3 'tag' 10 20 'loc' viewing")
+        Assert.Equal({"10", "20", "own", "tag", "1"}, {CStr(Robot.Deploy.LastLoc.MouX), CStr(Robot.Deploy.LastLoc.MouY), Robot.Deploy.LastLoc.MouOwner, Robot.Deploy.LastLoc.MouTag, CStr(Robot.Deploy.LastLoc.MouBut)})
+    End Sub
+
 End Class
