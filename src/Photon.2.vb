@@ -94,4 +94,37 @@ PhoFault:
         phoresult = Err.Number
         Resume Next
     End Function
+
+    '-------------------------------------------------------------------------------
+    ' The form's Hub: BaseDistrib hands it the Family.verb calls no family takes while "with"
+    ' names the Photon family
+    '-------------------------------------------------------------------------------
+    Public Function Hub(ByVal moder As String, ByVal verber As String, ByVal param As String) As Boolean
+        Hub = True
+        On Error GoTo EarlyDie
+        Select Case moder
+            Case "Get"
+                Select Case verber
+                    Case "VisibleF"
+                        BasisB.PushLogical(Visible)
+                    Case Else
+                        Hub = False
+                End Select
+            Case "Set"
+                Select Case verber
+                    Case "VisibleF"
+                        If BasisB.PopLogic() Then Show() Else Hide()
+                    Case Else
+                        Hub = False
+                End Select
+            Case Else
+                Hub = False
+        End Select
+        On Error GoTo 0
+        Exit Function
+EarlyDie:
+        If GlobalError(Err.Number, Err.Source() & "/Photon Hub/" & moder & "/" & verber, Err.Description()) Then
+            Resume Next
+        End If
+    End Function
 End Class
