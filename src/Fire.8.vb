@@ -104,7 +104,7 @@ Partial Public Class Fire
 ' one that failed.
 ZipFault:
         ZipError = VB6.Format(Err.Number) & ", " & Err.Description & " <" & Err.Source & "> ..."
-        LastZip = Err.Number
+        zipresult = Err.Number
         Resume Next
         Return NotZipVerb
     End Function
@@ -427,7 +427,7 @@ ZipFault:
         If mepnum > 0 Then
             ' Repeats until the family node has no children.
             Do While mepPool.Node(mepnum).ChildrenCount > 0
-                mepchld = mepPool.Node(mepnum).FirstSibling
+                mepchld = mepPool.Node(mepnum + 1)
                 mepPool.RemoveItem(mepchld.EnumIndex)
             Loop
         Else
