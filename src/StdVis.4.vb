@@ -71,7 +71,7 @@ Oops:
 		
 		' The text stays in VuError until read by "Error".
 		VuError = Format(Err.Number) & ", " & Err.Description & " <" & Err.Source & "> ..."
-		LastVu = CShort(Err.Number)
+		vuresult = Err.Number
 		Resume Next
 	End Function
 End Class

@@ -302,7 +302,7 @@ Oops:
 		
 		' The text stays in VuError until read by "Error".
 		VuError = Format(Err.Number) & ", " & Err.Description & " <" & Err.Source & "> ..."
-		LastVu = CShort(Err.Number)
+		vuresult = Err.Number
 		Resume Next
 	End Function
 	Private Sub VirRaiseEvent(ByRef imasker As Integer, ByRef idater As Integer, ByVal imasked As Integer, ByVal evtype As String, ByVal tagger As String, ByVal claimer As Byte, Optional ByVal Button As Integer = 0, Optional ByVal Shift As Integer = 0, Optional ByVal X As Single = 0, Optional ByVal Y As Single = 0)
