@@ -28,6 +28,7 @@ Public Class UiTests
     <Fact>
     Public Sub DebugViewsPlaceTheCaret()
         Dim f As Robot.Fire = Program.Fire
+        Results("'evX' 0 event")
         Assert.False(Runs("'a' !x { nosuch } 1 )( 'after'"))
         OnUi(Sub()
                  f.cmdWhereX.PerformClick()
@@ -38,7 +39,7 @@ Public Class UiTests
         Assert.Equal(OnUi(Function() CInt(f.txtPosX.Text)), OnUi(Function() f.txtVerbX.SelectionStart))
         Assert.Equal("'a' !x { nosuch } 1 )( 'after'", OnUi(Function() f.txtCallX.Text))
         Assert.Equal(Robot.BasisB.ObjectsC(1).Position, OnUi(Function() f.txtCallX.SelectionStart))
-        Assert.StartsWith("0 ", OnUi(Function() f.txtDoing.Text))
+        Assert.Equal("0 evX" & vbNewLine, OnUi(Function() f.txtDoing.Text))
     End Sub
 
     <Fact>
