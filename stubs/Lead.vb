@@ -135,8 +135,7 @@ Namespace AxLEADLib
 
     ''' <summary>The image view.</summary>
     Public Class AxLEAD
-        Inherits Control
-        Implements ISupportInitialize
+        Inherits AxStandIn
 
         Public Event ClickEvent As EventHandler
         Public Event DblClick As EventHandler
@@ -160,7 +159,6 @@ Namespace AxLEADLib
         Public Event ZoomInDone As _DLeadEvents_ZoomInDoneEventHandler
 
         Private mImage As Bitmap
-        Private mOcxState As AxHost.State
 
         Public Sub New()
             SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer, True)
@@ -174,21 +172,6 @@ Namespace AxLEADLib
             End Get
         End Property
 
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
-        End Sub
-
-        ''' <summary>Saved design-time state; kept as given.</summary>
-        Public Property OcxState() As AxHost.State
-            Get
-                Return mOcxState
-            End Get
-            Set(ByVal value As AxHost.State)
-                mOcxState = value
-            End Set
-        End Property
 
         ''' <summary>
         ''' The shown image, remade at the control's size when that changed: the old image is kept
@@ -445,8 +428,7 @@ Namespace AxLEADImgListLib
 
     ''' <summary>The image list.</summary>
     Public Class AxLEADImgList
-        Inherits Control
-        Implements ISupportInitialize
+        Inherits AxStandIn
 
         Public Event ClickEvent As EventHandler
         Public Event DblClick As EventHandler
@@ -462,7 +444,6 @@ Namespace AxLEADImgListLib
 
         Private WithEvents Bar As New VScrollBar
         Private mChosen As Integer = -1
-        Private mOcxState As AxHost.State
 
         Public Sub New()
             SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer, True)
@@ -473,21 +454,6 @@ Namespace AxLEADImgListLib
             AddHandler Items.CollectionChanged, AddressOf ItemsChanged
         End Sub
 
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
-        End Sub
-
-        ''' <summary>Saved design-time state; kept as given.</summary>
-        Public Property OcxState() As AxHost.State
-            Get
-                Return mOcxState
-            End Get
-            Set(ByVal value As AxHost.State)
-                mOcxState = value
-            End Set
-        End Property
 
         ''' <summary>Side of an item's square cell: the width left of the scroll bar.</summary>
         Private Function Side() As Integer

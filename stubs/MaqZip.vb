@@ -80,8 +80,7 @@ Namespace AxBWZipCompress303
     ''' The zip control placed on a form. It shows nothing at run time.
     ''' </summary>
     Public Class AxMaqZip
-        Inherits Control
-        Implements System.ComponentModel.ISupportInitialize
+        Inherits AxStandIn
 
         Public Event ZipFileInformation As __MaqZip_ZipFileInformationEventHandler
 
@@ -91,7 +90,6 @@ Namespace AxBWZipCompress303
         Private mBoost As Short
         Private mBusy As Boolean
         Private mPriority As Threading.ThreadPriority
-        Private mOcxState As AxHost.State
         Private mFiles As Integer
         Private mUncompressed As Long
         Private mCompressed As Long
@@ -101,21 +99,6 @@ Namespace AxBWZipCompress303
             Visible = False
         End Sub
 
-        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
-        End Sub
-
-        ''' <summary>Saved design-time state; kept as given.</summary>
-        Public Property OcxState() As AxHost.State
-            Get
-                Return mOcxState
-            End Get
-            Set(ByVal value As AxHost.State)
-                mOcxState = value
-            End Set
-        End Property
 
         Public ReadOnly Property NumberOfFiles() As Integer
             Get

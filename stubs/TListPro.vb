@@ -792,8 +792,7 @@ Namespace AxTListProLibCtl
 	End Class
 
 	Public Class AxTList
-		Inherits Control
-		Implements System.ComponentModel.ISupportInitialize
+		Inherits AxStandIn
 
 		Public Event ItemClick(ByVal sender As Object, ByVal e As _DTList8Events_ItemClickEvent)
 		Public Event ItemDblClick(ByVal sender As Object, ByVal e As _DTList8Events_ItemDblClickEvent)
@@ -843,7 +842,6 @@ Namespace AxTListProLibCtl
 		Private mDragFrom As Point
 		Private mDragging As Boolean
 
-		Public Property OcxState As AxHost.State
 		''' <summary>0: items cannot be dragged; otherwise a dropped item becomes the target's last child.</summary>
 		Public Property AutoDragMode As Integer
 		''' <summary>True: adding an item expands its parent.</summary>
@@ -880,12 +878,6 @@ Namespace AxTListProLibCtl
 			AddHandler mEdit.LostFocus, Sub(s, a) EndEdit(False)
 			Controls.Add(mBar)
 			Controls.Add(mEdit)
-		End Sub
-
-		Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
-		End Sub
-
-		Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
 		End Sub
 
 		' ---- the tree
