@@ -26,7 +26,8 @@ Imports System.IO
 
 Namespace AxLEADLib
 
-    Public Class _DLeadEvents_MouseDownEvent
+    ''' <summary>What the mouse events of both controls give: button, shift, x and y.</summary>
+    Public Class MouseEvent
         Inherits EventArgs
         Public button As Short
         Public shift As Short
@@ -38,36 +39,30 @@ Namespace AxLEADLib
             Me.shift = shift
             Me.x = x
             Me.y = y
+        End Sub
+    End Class
+
+    Public Class _DLeadEvents_MouseDownEvent
+        Inherits AxLEADLib.MouseEvent
+
+        Public Sub New(ByVal button As Short, ByVal shift As Short, ByVal x As Single, ByVal y As Single)
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
     Public Class _DLeadEvents_MouseMoveEvent
-        Inherits EventArgs
-        Public button As Short
-        Public shift As Short
-        Public x As Single
-        Public y As Single
+        Inherits AxLEADLib.MouseEvent
 
         Public Sub New(ByVal button As Short, ByVal shift As Short, ByVal x As Single, ByVal y As Single)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
     Public Class _DLeadEvents_MouseUpEvent
-        Inherits EventArgs
-        Public button As Short
-        Public shift As Short
-        Public x As Single
-        Public y As Single
+        Inherits AxLEADLib.MouseEvent
 
         Public Sub New(ByVal button As Short, ByVal shift As Short, ByVal x As Single, ByVal y As Single)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
@@ -376,47 +371,26 @@ Namespace AxLEADImgListLib
     End Class
 
     Public Class _LEADImgListEvents_MouseDownEvent
-        Inherits EventArgs
-        Public button As Short
-        Public shift As Short
-        Public x As Single
-        Public y As Single
+        Inherits AxLEADLib.MouseEvent
 
         Public Sub New(ByVal button As Short, ByVal shift As Short, ByVal x As Single, ByVal y As Single)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
     Public Class _LEADImgListEvents_MouseMoveEvent
-        Inherits EventArgs
-        Public button As Short
-        Public shift As Short
-        Public x As Single
-        Public y As Single
+        Inherits AxLEADLib.MouseEvent
 
         Public Sub New(ByVal button As Short, ByVal shift As Short, ByVal x As Single, ByVal y As Single)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
     Public Class _LEADImgListEvents_MouseUpEvent
-        Inherits EventArgs
-        Public button As Short
-        Public shift As Short
-        Public x As Single
-        Public y As Single
+        Inherits AxLEADLib.MouseEvent
 
         Public Sub New(ByVal button As Short, ByVal shift As Short, ByVal x As Single, ByVal y As Single)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
