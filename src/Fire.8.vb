@@ -122,7 +122,7 @@ ZipFault:
         Else
             MepDist.MepMode = verbroot
             If MepStyle(verbsuf) Then
-                MepBaseAct(MepDist.MepVerb)
+                MepBaseAct(MepDist.Mep & "|" & MepDist.MepVerb)
                 Found = True
             Else
                 Found = GtHub.Hub(MepDist.MepMode, MepDist.MepVerb, "")

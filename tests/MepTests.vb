@@ -45,6 +45,8 @@ Public Class MepTests
         Mouse(frm, 1, "OnMouseDown", "OnMouseUp", "OnMouseDoubleClick")
         Assert.True(Pumped("seq", "3"))
         Assert.Equal({CStr(frm.MepId), "1", "1", "2", "3"}, Results("_Who _At _Click _Dclick _Dbl"))
+        ' A "^" verb through the family runs the action stored for it.
+        Assert.Equal({"3"}, Results("'Pres|^Hello|_seq !Hello' Mep.Decode X.^Hello _Hello"))
         Results("'Pres' Mep.End '' with")
         Assert.True(frm.IsDisposed)
         Assert.False(Robot.MepDist.MepFrms.Contains("Frm" & frm.MepId))
