@@ -3,25 +3,20 @@
 ' controls: it is a small replacement written from StdVis's calls and event handlers, drawing with
 ' Windows Forms and System.Drawing.
 '
-' AxLEAD shows its image: a bitmap the size of the control, blank (the back colour) until drawn on,
-' kept when the control grows or shrinks. It raises ClickEvent, DblClick, MouseDownEvent,
-' MouseMoveEvent, MouseUpEvent, PaintEvent and ResizeEvent from its own click, double-click, mouse,
-' paint and resize. Save writes the image to a file. RGBfromHSV and HSV_HfromRGB / HSV_SfromRGB /
+' AxLEAD shows its back colour. It raises ClickEvent, DblClick, MouseDownEvent, MouseMoveEvent,
+' MouseUpEvent, PaintEvent and ResizeEvent from its own click, double-click, mouse, paint and
+' resize. Save writes what it shows to a bitmap file. RGBfromHSV and HSV_HfromRGB / HSV_SfromRGB /
 ' HSV_VfromRGB convert colours with these ranges: hue 0 to 359 degrees (0 red, 120 green, 240
 ' blue; RGBfromHSV takes any hue and wraps it), saturation and value 0 to 255 (like a colour
 ' byte). An OLE colour holds red in the low byte, then green, then blue.
-' AxLEADImgList shows the images of Items, one square cell each down the control, with a scroll
-' bar; a click on an item selects it (ItemUnSelected for the one selected before, then
-' ItemSelected; indexes count from 0), and the bar's moves raise Scroll.
+' AxLEADImgList raises ClickEvent, DblClick and the mouse events from its own; the program puts no
+' images into it, so ItemSelected, ItemUnSelected and Scroll are declared and raised by nothing.
 ' Mouse events give button 1 left, 2 right, 4 middle, shift 1 Shift, 2 Ctrl, 4 Alt (sums when
 ' several), x and y in pixels of the control.
 ' Events that stand for work no member here does (scanner pages and files, animation, zooming,
 ' pan window, progress, ready state, paint notification, regions, rubber band, the view's own
 ' scrolling) are declared and raised by nothing. No unlock key is asked for or needed.
 
-Imports System.Collections.ObjectModel
-Imports System.Collections.Specialized
-Imports System.ComponentModel
 Imports System.IO
 
 Namespace AxLEADLib
@@ -153,8 +148,6 @@ Namespace AxLEADLib
         Public Event TwainPage As EventHandler
         Public Event ZoomInDone As _DLeadEvents_ZoomInDoneEventHandler
 
-        Private mImage As Bitmap
-
         Public Sub New()
             SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer, True)
             BackColor = Color.White
@@ -167,44 +160,19 @@ Namespace AxLEADLib
             End Get
         End Property
 
-
         ''' <summary>
-        ''' The shown image, remade at the control's size when that changed: the old image is kept
-        ''' at the top left, new room gets the back colour. Nothing while the control has no area.
-        ''' </summary>
-        Private Function Shown() As Bitmap
-            If ClientSize.Width < 1 Or ClientSize.Height < 1 Then Return Nothing
-            If mImage Is Nothing OrElse mImage.Size <> ClientSize Then
-                Dim fresh As New Bitmap(ClientSize.Width, ClientSize.Height)
-                Using g As Graphics = Graphics.FromImage(fresh)
-                    g.Clear(BackColor)
-                    If mImage IsNot Nothing Then g.DrawImageUnscaled(mImage, 0, 0)
-                End Using
-                If mImage IsNot Nothing Then mImage.Dispose()
-                mImage = fresh
-            End If
-            Return mImage
-        End Function
-
-        ''' <summary>
-        ''' Writes the shown image to file. format 6 is a Windows bitmap (.bmp), the one format
-        ''' asked for; bits 24 writes full colour, bits 8 256 colours (3 bits red, 3 green, 2 blue,
-        ''' each colour to the nearest). quality and multipage mean nothing for a one-page bitmap.
+        ''' Writes the view, all back colour, to file as StdVis asks: format 6, a Windows bitmap
+        ''' (.bmp), of bits 8, 256 colours (3 bits red, 3 green, 2 blue, each to the nearest).
         ''' </summary>
         Public Sub Save(ByVal file As String, ByVal format As Integer, ByVal bits As Integer, ByVal quality As Integer, ByVal multipage As Integer)
-            If format <> 6 Then Throw New ArgumentException("File format " & format & " is not supported", "format")
-            If bits <> 8 And bits <> 24 Then Throw New ArgumentException(bits & " bits per pixel are not supported", "bits")
-            Dim img As Bitmap = Shown()
-            If img Is Nothing Then Throw New InvalidOperationException("The view has no image")
-
-            Dim w As Integer = img.Width
-            Dim h As Integer = img.Height
-            Dim stride As Integer = ((w * bits + 31) \ 32) * 4
-            Dim colours As Integer = If(bits = 8, 256, 0)
-            Dim offset As Integer = 14 + 40 + colours * 4
+            Dim w As Integer = Math.Max(1, ClientSize.Width)
+            Dim h As Integer = Math.Max(1, ClientSize.Height)
+            Dim stride As Integer = ((w + 3) \ 4) * 4
+            Dim offset As Integer = 14 + 40 + 256 * 4
+            Dim c As Color = BackColor
 
             Using out As New BinaryWriter(System.IO.File.Create(file))
-                ' File header, then the 40-byte info header; rows are stored bottom-up.
+                ' File header, then the 40-byte info header and the colour table.
                 out.Write(CByte(66))
                 out.Write(CByte(77))
                 out.Write(offset + stride * h)
@@ -214,31 +182,24 @@ Namespace AxLEADLib
                 out.Write(w)
                 out.Write(h)
                 out.Write(CShort(1))
-                out.Write(CShort(bits))
+                out.Write(CShort(8))
                 out.Write(0)
                 out.Write(stride * h)
                 out.Write(2835)
                 out.Write(2835)
-                out.Write(colours)
+                out.Write(256)
                 out.Write(0)
-                For i As Integer = 0 To colours - 1
+                For i As Integer = 0 To 255
                     out.Write(CByte(((i And 3) * 255) \ 3))
                     out.Write(CByte((((i >> 2) And 7) * 255) \ 7))
                     out.Write(CByte((((i >> 5) And 7) * 255) \ 7))
                     out.Write(CByte(0))
                 Next i
                 Dim row(stride - 1) As Byte
-                For y As Integer = h - 1 To 0 Step -1
-                    For x As Integer = 0 To w - 1
-                        Dim c As Color = img.GetPixel(x, y)
-                        If bits = 8 Then
-                            row(x) = CByte((((c.R * 7 + 127) \ 255) << 5) Or (((c.G * 7 + 127) \ 255) << 2) Or ((c.B * 3 + 127) \ 255))
-                        Else
-                            row(x * 3) = c.B
-                            row(x * 3 + 1) = c.G
-                            row(x * 3 + 2) = c.R
-                        End If
-                    Next x
+                For x As Integer = 0 To w - 1
+                    row(x) = CByte((((c.R * 7 + 127) \ 255) << 5) Or (((c.G * 7 + 127) \ 255) << 2) Or ((c.B * 3 + 127) \ 255))
+                Next x
+                For y As Integer = 1 To h
                     out.Write(row)
                 Next y
             End Using
@@ -301,8 +262,6 @@ Namespace AxLEADLib
         End Function
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-            Dim img As Bitmap = Shown()
-            If img IsNot Nothing Then e.Graphics.DrawImageUnscaled(img, 0, 0)
             MyBase.OnPaint(e)
             RaiseEvent PaintEvent(Me, EventArgs.Empty)
         End Sub
@@ -336,14 +295,6 @@ Namespace AxLEADLib
         Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
             MyBase.OnMouseUp(e)
             RaiseEvent MouseUpEvent(Me, New _DLeadEvents_MouseUpEvent(ButtonOf(e), ShiftNow(), e.X, e.Y))
-        End Sub
-
-        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-            If disposing AndAlso mImage IsNot Nothing Then
-                mImage.Dispose()
-                mImage = Nothing
-            End If
-            MyBase.Dispose(disposing)
         End Sub
 
     End Class
@@ -406,100 +357,17 @@ Namespace AxLEADImgListLib
 
         Public Event ClickEvent As EventHandler
         Public Event DblClick As EventHandler
-        Public Event ItemSelected As _LEADImgListEvents_ItemSelectedEventHandler
-        Public Event ItemUnSelected As _LEADImgListEvents_ItemUnSelectedEventHandler
         Public Event MouseDownEvent As _LEADImgListEvents_MouseDownEventHandler
         Public Event MouseMoveEvent As _LEADImgListEvents_MouseMoveEventHandler
         Public Event MouseUpEvent As _LEADImgListEvents_MouseUpEventHandler
+
+        ' Raised by nothing: the list never holds an item to select or scroll to.
+        Public Event ItemSelected As _LEADImgListEvents_ItemSelectedEventHandler
+        Public Event ItemUnSelected As _LEADImgListEvents_ItemUnSelectedEventHandler
         Public Event Scroll As EventHandler
 
-        ''' <summary>The images listed, top to bottom.</summary>
-        Public ReadOnly Items As New ObservableCollection(Of Image)
-
-        Private WithEvents Bar As New VScrollBar
-        Private mChosen As Integer = -1
-
         Public Sub New()
-            SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer, True)
             BackColor = Color.White
-            Bar.Dock = DockStyle.Right
-            Bar.Enabled = False
-            Controls.Add(Bar)
-            AddHandler Items.CollectionChanged, AddressOf ItemsChanged
-        End Sub
-
-
-        ''' <summary>Side of an item's square cell: the width left of the scroll bar.</summary>
-        Private Function Side() As Integer
-            Return Math.Max(1, ClientSize.Width - Bar.Width)
-        End Function
-
-        ''' <summary>The bar scrolls only when the items are taller than the control.</summary>
-        Private Sub Relayout()
-            Dim total As Integer = Items.Count * Side()
-            Dim view As Integer = Math.Max(1, ClientSize.Height)
-            If total > view Then
-                Bar.Maximum = total - 1
-                Bar.LargeChange = view
-                Bar.SmallChange = Side()
-                If Bar.Value > total - view Then Bar.Value = total - view
-                Bar.Enabled = True
-            Else
-                Bar.Value = 0
-                Bar.Enabled = False
-            End If
-            Invalidate()
-        End Sub
-
-        Private Sub ItemsChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs)
-            If mChosen >= Items.Count Then mChosen = -1
-            Relayout()
-        End Sub
-
-        Private Sub Bar_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Bar.ValueChanged
-            Invalidate()
-            RaiseEvent Scroll(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub OnResize(ByVal e As EventArgs)
-            MyBase.OnResize(e)
-            Relayout()
-        End Sub
-
-        ''' <summary>Each image fitted in its cell, keeping its shape; the selected cell framed.</summary>
-        Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-            Dim cell As Integer = Side()
-            For i As Integer = 0 To Items.Count - 1
-                Dim top As Integer = i * cell - Bar.Value
-                If top + cell > 0 And top < ClientSize.Height Then
-                    Dim img As Image = Items(i)
-                    If img IsNot Nothing AndAlso img.Width > 0 AndAlso img.Height > 0 Then
-                        Dim room As Integer = Math.Max(1, cell - 6)
-                        Dim scale As Double = Math.Min(room / img.Width, room / img.Height)
-                        Dim w As Integer = Math.Max(1, CInt(img.Width * scale))
-                        Dim h As Integer = Math.Max(1, CInt(img.Height * scale))
-                        e.Graphics.DrawImage(img, (cell - w) \ 2, top + (cell - h) \ 2, w, h)
-                    End If
-                    If i = mChosen Then
-                        Using pen As New Pen(SystemColors.Highlight, 2)
-                            e.Graphics.DrawRectangle(pen, 1, top + 1, cell - 2, cell - 2)
-                        End Using
-                    End If
-                End If
-            Next i
-            MyBase.OnPaint(e)
-        End Sub
-
-        ''' <summary>A click on an item other than the selected one selects it.</summary>
-        Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
-            MyBase.OnMouseClick(e)
-            Dim index As Integer = (e.Y + Bar.Value) \ Side()
-            If e.Y < 0 Or index >= Items.Count Or index = mChosen Then Exit Sub
-            Dim before As Integer = mChosen
-            mChosen = index
-            Invalidate()
-            If before >= 0 Then RaiseEvent ItemUnSelected(Me, New _LEADImgListEvents_ItemUnSelectedEvent(before))
-            RaiseEvent ItemSelected(Me, New _LEADImgListEvents_ItemSelectedEvent(index))
         End Sub
 
         Protected Overrides Sub OnClick(ByVal e As EventArgs)
