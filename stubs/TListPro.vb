@@ -50,9 +50,8 @@ Namespace TListProLibCtl
 		rtfNone = 0
 	End Enum
 
-	''' <summary>Sorting settings of an item, a level or a grid.</summary>
+	''' <summary>Sorting settings of an item, a level or a grid. Sorting is by text: the Sorting ones are taken and not used.</summary>
 	Public Class TListSortDef
-		Private ReadOnly mSort As New Dictionary(Of String, Object)
 		Friend mSorted As ESortState
 
 		Public Overridable Property Sorted() As ESortState
@@ -64,36 +63,18 @@ Namespace TListProLibCtl
 			End Set
 		End Property
 
-		Private Function Setting(ByVal key As String) As Object
-			Dim o As Object = Nothing
-			mSort.TryGetValue(key, o)
-			Return o
-		End Function
-
-		Public Property SortingStyle(ByVal i As Integer) As Integer
-			Get
-				Return CInt(Setting("S" & i))
-			End Get
+		Public WriteOnly Property SortingStyle(ByVal i As Integer) As Integer
 			Set(ByVal value As Integer)
-				mSort("S" & i) = value
 			End Set
 		End Property
 
-		Public Property SortingMethod(ByVal i As Integer) As Integer
-			Get
-				Return CInt(Setting("M" & i))
-			End Get
+		Public WriteOnly Property SortingMethod(ByVal i As Integer) As Integer
 			Set(ByVal value As Integer)
-				mSort("M" & i) = value
 			End Set
 		End Property
 
-		Public Property SortingKey(ByVal i As Integer) As Object
-			Get
-				Return Setting("K" & i)
-			End Get
+		Public WriteOnly Property SortingKey(ByVal i As Integer) As Object
 			Set(ByVal value As Object)
-				mSort("K" & i) = value
 			End Set
 		End Property
 	End Class
@@ -225,7 +206,6 @@ Namespace TListProLibCtl
 		Friend mFore As Integer = 0
 		Friend mBack As Integer = &HFFFFFF
 		Friend mGrid As TListGrid
-		Friend mPMType As Integer
 
 		Public Property CheckboxValue As Object = 0
 		Public Property Image As stdole.StdPicture
@@ -824,7 +804,6 @@ Namespace AxTListProLibCtl
 
 		Private Class MarkSlot
 			Public Picture As Image
-			Public Tag As Object
 			Public Hidden As Boolean
 		End Class
 		Private ReadOnly mMarks As New Dictionary(Of Integer, MarkSlot)
@@ -922,10 +901,7 @@ Namespace AxTListProLibCtl
 			If parent Is Nothing Then parent = mRoot
 			If Under(parent, n) Then Throw New ArgumentException("An item cannot go under itself")
 			If after Is n Then Return
-			If n.mParent IsNot Nothing Then
-				n.mParent.mKids.Remove(n)
-				mFlatOk = False
-			End If
+			If n.mParent IsNot Nothing Then n.mParent.mKids.Remove(n)
 			n.mParent = parent
 			If after Is Nothing Then
 				parent.mKids.Add(n)
@@ -937,15 +913,7 @@ Namespace AxTListProLibCtl
 				mNew = n
 				If ExpandNewItem Then parent.mExpanded = True
 			End If
-			If mFlatOk Then
-				' Fast path: an item that ends the display order just goes at the end.
-				Dim a As TListNode = n
-				Do While a.mParent IsNot Nothing AndAlso a.mParent.mKids(a.mParent.mKids.Count - 1) Is a
-					a = a.mParent
-				Loop
-				If a Is mRoot Then FlatAdd(n) Else mFlatOk = False
-			End If
-			Repaint()
+			Changed()
 		End Sub
 
 		Friend Sub Changed()
@@ -1132,12 +1100,8 @@ Namespace AxTListProLibCtl
 			End Set
 		End Property
 
-		Public Property MarkTag(ByVal i As Integer) As Object
-			Get
-				Return Slot(i).Tag
-			End Get
+		Public WriteOnly Property MarkTag(ByVal i As Integer) As Object
 			Set(ByVal value As Object)
-				Slot(i).Tag = value
 			End Set
 		End Property
 
@@ -1152,12 +1116,8 @@ Namespace AxTListProLibCtl
 			End Set
 		End Property
 
-		Public Property ItemPMPicType(ByVal index As Integer) As Integer
-			Get
-				Return Node(index).mPMType
-			End Get
+		Public WriteOnly Property ItemPMPicType(ByVal index As Integer) As Integer
 			Set(ByVal value As Integer)
-				Node(index).mPMType = value
 			End Set
 		End Property
 
@@ -1382,10 +1342,7 @@ Namespace AxTListProLibCtl
 		' ---- display
 
 		''' <summary>False: changes do not repaint until Redraw is True again or RefreshItems.</summary>
-		Public Property Redraw() As Boolean
-			Get
-				Return mRedraw
-			End Get
+		Public WriteOnly Property Redraw() As Boolean
 			Set(ByVal value As Boolean)
 				mRedraw = value
 				If value Then Repaint()
@@ -1530,22 +1487,6 @@ Namespace AxTListProLibCtl
 
 		' ---- user actions and their events
 
-		Private Shared Function VbButton(ByVal b As MouseButtons) As Integer
-			Dim v As Integer = 0
-			If (b And MouseButtons.Left) <> 0 Then v = v Or 1
-			If (b And MouseButtons.Right) <> 0 Then v = v Or 2
-			If (b And MouseButtons.Middle) <> 0 Then v = v Or 4
-			Return v
-		End Function
-
-		Private Shared Function VbShift() As Integer
-			Dim v As Integer = 0
-			If (ModifierKeys And Keys.Shift) <> 0 Then v = v Or 1
-			If (ModifierKeys And Keys.Control) <> 0 Then v = v Or 2
-			If (ModifierKeys And Keys.Alt) <> 0 Then v = v Or 4
-			Return v
-		End Function
-
 		Private Sub UserExpand(ByVal n As TListNode, ByVal open As Boolean)
 			If n.mExpanded = open Then Return
 			n.mExpanded = open
@@ -1561,7 +1502,7 @@ Namespace AxTListProLibCtl
 		Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
 			MyBase.OnMouseDown(e)
 			Focus()
-			RaiseEvent MouseDownEvent(Me, New _DTList8Events_MouseDownEvent With {.button = VbButton(e.Button), .x = e.X, .y = e.Y})
+			RaiseEvent MouseDownEvent(Me, New _DTList8Events_MouseDownEvent With {.button = AxLEADLib.ButtonOf(e), .x = e.X, .y = e.Y})
 			Dim ln As DLine = LineAt(e.Y)
 			If ln Is Nothing Then Return
 			If ln.Grid IsNot Nothing Then
@@ -1570,7 +1511,7 @@ Namespace AxTListProLibCtl
 					Dim l As Integer = ln.Grid.LeftOf(c)
 					If ln.Grid.mColList(c).Visible AndAlso x >= l AndAlso x < l + ln.Grid.mColList(c).Width Then
 						ln.Grid.Activate(ln.Row, c)
-						RaiseEvent GridCellClick(Me, New _DTList8Events_GridCellClickEvent With {.button = VbButton(e.Button)})
+						RaiseEvent GridCellClick(Me, New _DTList8Events_GridCellClickEvent With {.button = AxLEADLib.ButtonOf(e)})
 						RaiseEvent GridCellActivate(Me, New _DTList8Events_GridCellActivateEvent With {.objGridCell = ln.Grid.ActiveCell})
 						Exit For
 					End If
@@ -1641,7 +1582,7 @@ Namespace AxTListProLibCtl
 		Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
 			MyBase.OnMouseWheel(e)
 			ScrollTo(mBar.Value - e.Delta \ 40)
-			RaiseEvent MouseWheelEvent(Me, New _DTList8Events_MouseWheelEvent With {.shift = VbShift(), .x = e.X, .y = e.Y, .button = VbButton(e.Button)})
+			RaiseEvent MouseWheelEvent(Me, New _DTList8Events_MouseWheelEvent With {.shift = AxLEADLib.ShiftNow(), .x = e.X, .y = e.Y, .button = AxLEADLib.ButtonOf(e)})
 		End Sub
 
 		Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
