@@ -17,9 +17,9 @@
 '   Raises ZipFileInformation once per entry and sets NumberOfFiles, TotalUncompressedSize and
 '   TotalCompressedSize.
 ' Each returns a ZipResult code (0 = done). A missing archive raises error 53.
-' CancelOperation, PauseExecution and ResumeExecution act on a running operation (reached from an
-' event handler, or a timer while paused); each new operation starts unpaused and uncancelled.
-' Status() gives a ZipStatus. CPUBoost non-zero raises the thread's priority while one runs.
+' Status() gives a ZipStatus: Busy while an operation runs. Nothing else runs meanwhile, so
+' CancelOperation, PauseExecution and ResumeExecution only set the status (Cancelled, Paused, and
+' from Paused back to Idle). CPUBoost non-zero raises the thread's priority while one runs.
 
 Imports System.IO
 Imports System.IO.Compression
@@ -31,8 +31,6 @@ Namespace BWZipCompress303
         Done = 0
         ''' <summary>No file or entry matched the mask.</summary>
         NothingMatched = 1
-        ''' <summary>CancelOperation stopped the operation.</summary>
-        Cancelled = 2
     End Enum
 
     ''' <summary>What Status() reports.</summary>
@@ -85,11 +83,7 @@ Namespace AxBWZipCompress303
         Public Event ZipFileInformation As __MaqZip_ZipFileInformationEventHandler
 
         Private mState As BWZipCompress303.ZipStatus = BWZipCompress303.ZipStatus.Idle
-        Private mCancel As Boolean
-        Private mPause As Boolean
         Private mBoost As Short
-        Private mBusy As Boolean
-        Private mPriority As Threading.ThreadPriority
         Private mFiles As Integer
         Private mUncompressed As Long
         Private mCompressed As Long
@@ -132,64 +126,44 @@ Namespace AxBWZipCompress303
             Return mState
         End Function
 
-        ''' <summary>Stops the running operation after the current entry.</summary>
         Public Sub CancelOperation()
-            mCancel = True
-            mPause = False
             mState = BWZipCompress303.ZipStatus.Cancelled
         End Sub
 
-        ''' <summary>Holds the running operation before its next entry until resumed or cancelled.</summary>
         Public Sub PauseExecution()
-            mPause = True
             mState = BWZipCompress303.ZipStatus.Paused
         End Sub
 
         Public Sub ResumeExecution()
-            If mPause Then
-                mPause = False
-                mState = If(mBusy, BWZipCompress303.ZipStatus.Busy, BWZipCompress303.ZipStatus.Idle)
-            End If
+            If mState = BWZipCompress303.ZipStatus.Paused Then mState = BWZipCompress303.ZipStatus.Idle
         End Sub
 
-        Private Sub StartWork()
-            mCancel = False
-            mPause = False
-            mBusy = True
+        ''' <summary>Runs job while Status gives Busy, at a raised priority when CPUBoost is set.</summary>
+        Private Sub Working(ByVal job As Action)
+            Dim priority As Threading.ThreadPriority = Threading.Thread.CurrentThread.Priority
             mState = BWZipCompress303.ZipStatus.Busy
-            mPriority = Threading.Thread.CurrentThread.Priority
             If mBoost <> 0 Then Threading.Thread.CurrentThread.Priority = Threading.ThreadPriority.AboveNormal
+            Try
+                job()
+            Finally
+                Threading.Thread.CurrentThread.Priority = priority
+                mState = BWZipCompress303.ZipStatus.Idle
+            End Try
         End Sub
 
-        Private Function EndWork(ByVal result As BWZipCompress303.ZipResult) As BWZipCompress303.ZipResult
-            Threading.Thread.CurrentThread.Priority = mPriority
-            mBusy = False
-            If mCancel Then
-                result = BWZipCompress303.ZipResult.Cancelled
-            Else
-                mState = BWZipCompress303.ZipStatus.Idle
-            End If
-            Return result
-        End Function
-
-        ''' <summary>
-        ''' Called before each entry: waits while paused (letting the form's events run, so a
-        ''' resume can come), then tells whether the operation was cancelled.
-        ''' </summary>
-        Private Function Halted() As Boolean
-            Do While mPause And Not mCancel
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            Loop
-            Return mCancel
-        End Function
-
-        Private Shared Function OpenExisting(ByVal zipname As String, ByVal mode As ZipArchiveMode) As ZipArchive
+        ''' <summary>Hands each entry of the archive zipname to act; a missing archive raises error 53.</summary>
+        Private Sub EachEntry(ByVal zipname As String, ByVal act As Action(Of ZipArchiveEntry))
             If Not IO.File.Exists(zipname) Then
                 Err.Raise(53, "MaqZip", "Zip archive not found: " & zipname)
             End If
-            Return ZipFile.Open(zipname, mode)
-        End Function
+            Using archive As ZipArchive = ZipFile.OpenRead(zipname)
+                Working(Sub()
+                            For Each entry As ZipArchiveEntry In archive.Entries
+                                act(entry)
+                            Next
+                        End Sub)
+            End Using
+        End Sub
 
         Public Function ZipCompress(ByVal pathname As String, ByVal srcname As String, ByVal zipname As String, ByVal destname As String, ByVal options As String) As BWZipCompress303.ZipResult
             Dim result As BWZipCompress303.ZipResult = BWZipCompress303.ZipResult.NothingMatched
@@ -201,26 +175,22 @@ Namespace AxBWZipCompress303
             If prefix <> "" And Not prefix.EndsWith("/") Then prefix &= "/"
             Dim target As String = Path.GetFullPath(zipname)
 
-            StartWork()
-            Try
-                If files.Length > 0 Then
-                    Using archive As ZipArchive = ZipFile.Open(zipname, ZipArchiveMode.Update)
-                        For Each file As String In files
-                            If Halted() Then Exit For
-                            ' The archive does not go into itself when it lies in the folder.
-                            If String.Equals(Path.GetFullPath(file), target, StringComparison.OrdinalIgnoreCase) Then Continue For
-                            ' The found paths begin with the folder as given; the rest names the entry.
-                            Dim entryname As String = prefix & Replace(Replace(file.Substring(folder.Length), "\", "/"), Path.DirectorySeparatorChar, "/").TrimStart("/"c)
-                            Dim old As ZipArchiveEntry = archive.GetEntry(entryname)
-                            If old IsNot Nothing Then old.Delete()
-                            archive.CreateEntryFromFile(file, entryname)
-                            result = BWZipCompress303.ZipResult.Done
-                        Next
-                    End Using
-                End If
-            Finally
-                result = EndWork(result)
-            End Try
+            If files.Length > 0 Then
+                Using archive As ZipArchive = ZipFile.Open(zipname, ZipArchiveMode.Update)
+                    Working(Sub()
+                                For Each file As String In files
+                                    ' The archive does not go into itself when it lies in the folder.
+                                    If String.Equals(Path.GetFullPath(file), target, StringComparison.OrdinalIgnoreCase) Then Continue For
+                                    ' The found paths begin with the folder as given; the rest names the entry.
+                                    Dim entryname As String = prefix & Replace(Replace(file.Substring(folder.Length), "\", "/"), Path.DirectorySeparatorChar, "/").TrimStart("/"c)
+                                    Dim old As ZipArchiveEntry = archive.GetEntry(entryname)
+                                    If old IsNot Nothing Then old.Delete()
+                                    archive.CreateEntryFromFile(file, entryname)
+                                    result = BWZipCompress303.ZipResult.Done
+                                Next
+                            End Sub)
+                End Using
+            End If
             Return result
         End Function
 
@@ -230,52 +200,34 @@ Namespace AxBWZipCompress303
             Dim whole As Boolean = InStr(mask, "/") > 0
             Dim folder As String = Path.GetFullPath(If(destname = "", ".", destname))
 
-            Using archive As ZipArchive = OpenExisting(zipname, ZipArchiveMode.Read)
-                StartWork()
-                Try
-                    For Each entry As ZipArchiveEntry In archive.Entries
-                        If Halted() Then Exit For
-                        Dim tested As String = If(whole, entry.FullName, entry.Name)
-                        If entry.Name = "" And Not whole Then tested = entry.FullName
-                        If Not LCase(tested) Like LCase(mask) Then Continue For
-                        Dim outpath As String = Path.Combine(folder, Replace(entry.FullName, "/", Path.DirectorySeparatorChar))
-                        If entry.Name = "" Then
-                            ' A folder entry.
-                            Directory.CreateDirectory(outpath)
-                        Else
-                            Directory.CreateDirectory(Path.GetDirectoryName(outpath))
-                            entry.ExtractToFile(outpath, True)
-                        End If
-                        result = BWZipCompress303.ZipResult.Done
-                    Next
-                Finally
-                    result = EndWork(result)
-                End Try
-            End Using
+            EachEntry(zipname, Sub(entry)
+                                   Dim tested As String = If(whole, entry.FullName, entry.Name)
+                                   If entry.Name = "" And Not whole Then tested = entry.FullName
+                                   If Not LCase(tested) Like LCase(mask) Then Return
+                                   Dim outpath As String = Path.Combine(folder, Replace(entry.FullName, "/", Path.DirectorySeparatorChar))
+                                   If entry.Name = "" Then
+                                       ' A folder entry.
+                                       Directory.CreateDirectory(outpath)
+                                   Else
+                                       Directory.CreateDirectory(Path.GetDirectoryName(outpath))
+                                       entry.ExtractToFile(outpath, True)
+                                   End If
+                                   result = BWZipCompress303.ZipResult.Done
+                               End Sub)
             Return result
         End Function
 
         Public Function GetZipInfo(ByVal zipname As String) As BWZipCompress303.ZipResult
-            Dim result As BWZipCompress303.ZipResult = BWZipCompress303.ZipResult.Done
-
-            Using archive As ZipArchive = OpenExisting(zipname, ZipArchiveMode.Read)
-                mFiles = 0
-                mUncompressed = 0
-                mCompressed = 0
-                StartWork()
-                Try
-                    For Each entry As ZipArchiveEntry In archive.Entries
-                        If Halted() Then Exit For
-                        mFiles += 1
-                        mUncompressed += entry.Length
-                        mCompressed += entry.CompressedLength
-                        RaiseEvent ZipFileInformation(Me, New __MaqZip_ZipFileInformationEvent(entry.FullName, entry.LastWriteTime.DateTime, Crc32(entry), entry.Length))
-                    Next
-                Finally
-                    result = EndWork(result)
-                End Try
-            End Using
-            Return result
+            mFiles = 0
+            mUncompressed = 0
+            mCompressed = 0
+            EachEntry(zipname, Sub(entry)
+                                   mFiles += 1
+                                   mUncompressed += entry.Length
+                                   mCompressed += entry.CompressedLength
+                                   RaiseEvent ZipFileInformation(Me, New __MaqZip_ZipFileInformationEvent(entry.FullName, entry.LastWriteTime.DateTime, Crc32(entry), entry.Length))
+                               End Sub)
+            Return BWZipCompress303.ZipResult.Done
         End Function
 
         ''' <summary>CRC-32 (the zip polynomial) over the entry's uncompressed bytes.</summary>
