@@ -98,8 +98,8 @@ Namespace DAO
             End Set
         End Property
 
-        ' Positions on the first row, in the order of the index, whose index columns equal the
-        ' keys (the first key for the first column, the second for the second).
+        ' Positions on the first row whose index columns equal the keys (the first key for the
+        ' first column, the second for the second); the program gives a key for each column.
         Public Sub Seek(ByVal comparison As String, ByVal key1 As Object, Optional ByVal key2 As Object = Nothing)
             Dim keys() As Object
             Dim i As Integer
@@ -112,13 +112,7 @@ Namespace DAO
                 For i = 0 To keys.Length - 1
                     If CompareValues(indexCols(i), row(indexCols(i)), keys(i)) <> 0 Then same = False : Exit For
                 Next
-                If same Then
-                    If current Is Nothing Then
-                        current = row
-                    ElseIf CompareRows(row, current) < 0 Then
-                        current = row
-                    End If
-                End If
+                If same Then current = row : Exit For
             Next
             notFound = (current Is Nothing)
         End Sub
@@ -138,15 +132,6 @@ Namespace DAO
         Friend Function ValueAt(ByVal column As Integer) As Object
             If current Is Nothing Then Throw New InvalidOperationException("There is no current record")
             Return current(column)
-        End Function
-
-        Private Function CompareRows(ByVal a() As Object, ByVal b() As Object) As Integer
-            Dim i, c As Integer
-            For i = 0 To indexCols.Length - 1
-                c = CompareValues(indexCols(i), a(indexCols(i)), b(indexCols(i)))
-                If c <> 0 Then Return c
-            Next
-            Return 0
         End Function
 
         Private Function CompareValues(ByVal column As Integer, ByVal a As Object, ByVal b As Object) As Integer
