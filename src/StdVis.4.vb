@@ -5,7 +5,7 @@ Partial Public Class StdVis
 	Inherits System.Windows.Forms.Form
 	Public Function ActVu(ByVal verbsuf As String) As Boolean
 		
-		'set and read the view's own state for the Vu verbs
+		'set the view's own state for the Vu verbs
 		
 		ActVu = True
 		vuresult = 0
@@ -30,34 +30,22 @@ Partial Public Class StdVis
 			Case "Mask"
 				IdataVu = PopInt
 				ImaskVu = PopInt
-			Case "_Mask"
-				PushStr(ImaskVu)
-				PushStr(IdataVu)
 			Case "AltMask"
 				IdataAlt = PopInt
 				ImaskAlt = PopInt
-			Case "_AltMask"
-				PushStr(ImaskAlt)
-				PushStr(IdataAlt)
 				
 			' Replaces the key queue ("dddkeys|dddkeys|...", see TwainSendKeys) and starts playing
-			' it; "_Keys" gives what is still to be sent.
+			' it.
 			Case "Keys"
 				TwainTimer.Enabled = False
 				KeysDist = CheckNull(PopObject())
 				TriggerTwain()
-			Case "_Keys"
-				PushStr(KeysDist)
 				
 			' Scanned pages are saved as TwainRoot & TwainNext & ".bmp".
 			Case "TwainRoot"
 				TwainRoot = CheckNull(PopObject())
-			Case "_TwainRoot"
-				PushStr(TwainRoot)
 			Case "TwainNext"
 				TwainNext = PopInt
-			Case "_TwainNext"
-				PushStr(TwainNext)
 				
 			Case Else
 				ActVu = False

@@ -60,16 +60,16 @@ Public Class ViewTests
             Assert.Equal({"*"}, Results("false Vid.Fault Vid.Error"))
 
             Results("'Look' viewer")
-            Assert.Equal({"|002|"}, Results("'001|002|' Vu.Keys Vu._Keys"))
+            Results("'001|002|' Vu.Keys")
             Assert.Equal(100, OnUi(Function() v.TwainTimer.Interval))
             Assert.True(WaitFor(Function() Not v.TwainTimer.Enabled))
             Assert.Equal(200, OnUi(Function() v.TwainTimer.Interval))
-            Assert.Equal({""}, Results("Vu._Keys"))
 
             Results("'" & dir & "Page' Vu.TwainRoot 4 Vu.TwainNext")
             OnUi(Sub() v.TwainPageParse())
-            Assert.Equal({"5"}, Results("Vu._TwainNext"))
+            OnUi(Sub() v.TwainPageParse())
             Assert.Equal("BM", IO.File.ReadAllText(dir & "Page4.bmp").Substring(0, 2))
+            Assert.True(IO.File.Exists(dir & "Page5.bmp"))
         Finally
             Results("'' viewer 'Look' Mep.End")
         End Try
