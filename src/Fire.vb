@@ -155,8 +155,8 @@
         Return 1
     End Function
     ''' <summary>
-    ''' The returned handle stays open until it is passed to CloseHandle. A return of zero means the
-    ''' open failed.
+    ''' The returned handle is the process id: nothing stays open, and CloseHandle does nothing. A
+    ''' return of zero means the open failed.
     ''' </summary>
     Private Function OpenProcess(ByVal dwDesiredAccess As Integer, ByVal bInheritHandle As Integer, ByVal dwProcessId As Integer) As Integer
         ' The process id serves as the handle.
