@@ -12,6 +12,8 @@ Public Class StartTests
         Assert.Equal(Robot.Deploy.ApplicPath & "Bin\", Robot.Deploy.ActBin)
         Assert.Equal(Robot.Deploy.ApplicPath, OnUi(Function() f.GetValue("Imager")))
         Assert.True(WaitFor(Function() f.Timer3.Enabled))
+        ' The test host's own arguments make this the dropped-items start: itemdrop.txt ran.
+        Assert.Equal("True", OnUi(Function() f.GetValue("Dropped")))
     End Sub
 
     <Fact>

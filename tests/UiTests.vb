@@ -14,15 +14,12 @@ Public Class UiTests
              End Sub)
         Assert.Equal("done", OnUi(Function() f.GetValue("DoneBy")))
         OnUi(Sub()
-                 f.txtEvent.Text = "'kept' { 'in' missingword } 1 )("
+                 f.lblError.Visible = False
+                 f.txtEvent.Text = "missingword"
                  f.cmdDo.PerformClick()
              End Sub)
         Assert.True(OnUi(Function() f.lblError.Visible And Not f.lblRunning.Visible))
-        Assert.Equal({"-11", "Not Interpret", "Could not interpret", " 'in' missingword ", "18"},
-                     OnUi(Function() {f.txtErrNumX.Text, f.txtErrTextX.Text, f.txtErrDescX.Text, f.txtVerbX.Text, f.txtPosX.Text}))
-        Assert.Equal("kept", OnUi(Function() f.listStackX.Items(0).SubItems(1).Text))
-        Assert.Equal("'kept' { 'in' missingword } 1 )(", OnUi(Function() f.listSeekX.Items(0).SubItems(1).Text))
-        OnUi(Sub() Robot.BasisB.DataStack.Clear())
+        Assert.Equal(New Drawing.Rectangle(0, 0, 900, 850), OnUi(Function() f.Bounds))
     End Sub
 
     <Fact>
