@@ -306,19 +306,11 @@ Namespace AxLEADImgListLib
     Public Class _LEADImgListEvents_ItemSelectedEvent
         Inherits EventArgs
         Public nIndex As Integer
-
-        Public Sub New(ByVal nIndex As Integer)
-            Me.nIndex = nIndex
-        End Sub
     End Class
 
     Public Class _LEADImgListEvents_ItemUnSelectedEvent
         Inherits EventArgs
         Public nIndex As Integer
-
-        Public Sub New(ByVal nIndex As Integer)
-            Me.nIndex = nIndex
-        End Sub
     End Class
 
     Public Class _LEADImgListEvents_MouseDownEvent
