@@ -379,7 +379,7 @@ Errors:
             If NumArgs >= 1 Then
                 ' Removes the first argument plus one separator character, leaving the rest of the
                 ' line for the script.
-                CmdLine = Strings.Right(CmdLine, Len(CmdLine) - Len(ArgArray(1)) - 1)
+                CmdLine = Strings.Mid(CmdLine, Len(ArgArray(1)) + 2)
                 ApplicLine = "@>cmdliner.txt@"
                 Me.Hide()
             Else

@@ -34,6 +34,7 @@ Public Class StartTests
     <Fact>
     Public Sub StarArgumentRunsCmdlinerWithTheRestOfTheLine()
         Assert.Equal("hi", Started("'*go' ""'hi'"" ""'{out}'"" write System.Exit", Nothing, Nothing, Nothing))
+        Assert.Equal("*go", Started("*go", "cmdliner.txt", "cmds !Rest '{out}' write System.Exit", Nothing))
     End Sub
 
     <Fact>
