@@ -200,7 +200,7 @@ L9:     If Erring(Err.Number, Err.Source & "/Time Support/" & verbsuf, Err.Descr
         CurChr = 1
 
         ' An empty input returns an empty string without entering the loop.
-        Do Until CurChr - 1 = Len(StringToDecode)
+        Do Until CurChr - 1 >= Len(StringToDecode)
             Select Case Mid(StringToDecode, CurChr, 1)
                 Case "+"
                     TempAns = TempAns & " "

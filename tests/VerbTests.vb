@@ -7,8 +7,8 @@ Public Class VerbTests
 
     <Fact>
     Public Sub TextVerbsConvert()
-        Assert.Equal({"FF", "255", "4142", "AB", "a%20b%26c", "a b&c", "a b!", "C:", "040101"},
-                     Results("255 16 base 'FF' -16 base 'AB' hexstr '4142' strhex 'a b&c' escape 'a%20b%26c' unescape 'a+b%21' System.UrlDec 'C:\dir\a.txt' drive version"))
+        Assert.Equal({"FF", "255", "4142", "AB", "a%20b%26c", "a b&c", "a b!", "a" & vbNullChar, "C:", "040101"},
+                     Results("255 16 base 'FF' -16 base 'AB' hexstr '4142' strhex 'a b&c' escape 'a%20b%26c' unescape 'a+b%21' System.UrlDec 'a%' System.UrlDec 'C:\dir\a.txt' drive version"))
         Assert.False(Runs("'G' -16 base"))
     End Sub
 
