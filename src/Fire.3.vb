@@ -248,9 +248,8 @@ Partial Public Class Fire
                         Position = EndPos
                         If XitFlag Then
                         Else
-                            ' A popped name also loses its first character to the Mid below.
-                            If Len(substr) = 1 Then substr = PopObject()
-                            substr = Mid(substr, 2)
+                            ' A lone ";" pops the name; ";name" drops its ";".
+                            If Len(substr) = 1 Then substr = PopObject() Else substr = Mid(substr, 2)
                             ' If false, the variable's current value is pushed back in place of
                             ' the assignment.
                             If PopLogic() Then

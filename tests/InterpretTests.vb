@@ -29,6 +29,7 @@ Public Class InterpretTests
     Public Sub SemicolonAssignsOrRevertsAndEqualsCountsDown()
         Assert.Equal({"b", "a", "a"}, Results("'a' !v 'b' false ;v _v"))
         Assert.Equal({"b"}, Results("'a' !v 'b' true ;v _v"))
+        Assert.Equal({"c"}, Results("'c' true 'v' ; _v"))
         Assert.Equal({"False", "True", "-1"}, Results("'1' !c =c =c _c"))
     End Sub
 
