@@ -603,6 +603,8 @@ ZipFault:
 
         If Len(Rst) > 0 Then
             If Interpreting Then
+                ' Put back for the next tick, which tries again.
+                Restarter = Rst
                 Timer2.Interval = 500
                 Timer2.Enabled = True
             Else

@@ -1,4 +1,5 @@
 Option Strict Off
+Imports System.Reflection
 
 ''' <summary>
 ''' The start modes, on copies of the program started as its users start it.
@@ -14,6 +15,18 @@ Public Class StartTests
         Assert.True(WaitFor(Function() f.Timer3.Enabled))
         ' The test host's own arguments make this the dropped-items start: itemdrop.txt ran.
         Assert.Equal("True", OnUi(Function() f.GetValue("Dropped")))
+    End Sub
+
+    <Fact>
+    Public Sub AStartLineDueWhileAScriptRunsWaitsForIt()
+        Dim f As Robot.Fire = Program.Fire
+        OnUi(Sub()
+                 GetType(Robot.Fire).GetField("Restarter", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, "'later' !Restarted")
+                 Robot.ErrorManager.Interpreting = True
+                 GetType(Robot.Fire).GetMethod("Timer2_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {f.Timer2, EventArgs.Empty})
+                 Robot.ErrorManager.Interpreting = False
+             End Sub)
+        Assert.True(WaitFor(Function() f.GetValue("Restarted") = "later"))
     End Sub
 
     <Fact>
