@@ -203,7 +203,7 @@ ZipFault:
         Dim mepout As String
         Dim n As Integer = PoolM(formck)
         If n > 0 Then
-            mepout = CLng(mepPool.Node(n).Values.Item("_Fname").Value)
+            mepout = CStr(mepPool.Node(n).Values.Item("_Fname").Value)
             Return mepout
         Else
             Return ""

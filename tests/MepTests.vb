@@ -42,6 +42,7 @@ Public Class MepTests
             "'Pres|^NodeDclick|+seq !Dclick' Mep.Decode 'Pres|^DblClick|+seq !Dbl' Mep.Decode"))
         Dim frm As Robot.StdPres = PresForm()
         Assert.True(OnUi(Function() frm.Visible))
+        Assert.Equal("Pres", OnUi(Function() Program.Fire.[NameOf](frm.MepId)))
         Mouse(frm, 1, "OnMouseDown", "OnMouseUp", "OnMouseDoubleClick")
         Assert.True(Pumped("seq", "3"))
         Assert.Equal({CStr(frm.MepId), "1", "1", "2", "3"}, Results("_Who _At _Click _Dclick _Dbl"))
