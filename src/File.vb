@@ -76,8 +76,8 @@ Errors:
     ''' after the verb that called it once the file's text and tail are done.
     ''' </summary>
     Public Sub FlexGo(ByVal path As String, ByVal tail As String)
-        ' Read as ASCII, like an @file@ include.
-        Fire.Run(FileIO.FileSystem.ReadAllText(path, System.Text.Encoding.ASCII) & tail)
+        ' Read in the ANSI code page, like an @file@ include.
+        Fire.Run(FileIO.FileSystem.ReadAllText(path, System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)) & tail)
     End Sub
 
 End Module

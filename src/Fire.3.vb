@@ -329,9 +329,9 @@ Partial Public Class Fire
                             ' jumping to L6; the handler is restored right after.
                             On Error Resume Next
 
-                            ' The file is read as ASCII, so any byte above 127 comes back as "?"
-                            ' and the curly-quote and en-dash cases never see it from a file.
-                            If Len(FileProc) > 0 Then Verb = Microsoft.VisualBasic.FileIO.FileSystem.ReadAllText(FileProc, System.Text.Encoding.ASCII)
+                            ' The file is read in the ANSI code page that Asc uses, so its curly
+                            ' quotes and en dashes reach their cases.
+                            If Len(FileProc) > 0 Then Verb = Microsoft.VisualBasic.FileIO.FileSystem.ReadAllText(FileProc, System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage))
                             On Error GoTo L6
 
                         End If

@@ -62,6 +62,9 @@ Public Class InterpretTests
         IO.File.WriteAllText(dir & "inc.txt", "'from' !Inc" & vbCrLf & "_Inc")
         Assert.Equal({"from", "after"}, Results("@" & dir & "inc.txt@ 'after'"))
         Assert.Equal({"after"}, Results("@" & dir & "missing.txt@ 'after'"))
+        ' Saved in the ANSI code page: curly quotes and an en dash.
+        IO.File.WriteAllText(dir & "curly.txt", ChrW(&H2018) & "from" & ChrW(&H2019) & " " & ChrW(&H2013) & "3", Text.Encoding.GetEncoding(1252))
+        Assert.Equal({"from", "-3"}, Results("@" & dir & "curly.txt@"))
     End Sub
 
     <Fact>
