@@ -665,6 +665,7 @@ Public Class StdPres
             CType(Grider, TListProLibCtl.TListGrid).ShowColTitles = PopLogic()
             CType(Grider, TListProLibCtl.TListGrid).ShowRowTitles = PopLogic()
           Case "Level"
+            long1 = PopLong()
             Lever = trNodes.LevelDefs.Item(long1)
           Case "Load"
             ' Load errors are swallowed, so a bad file leaves the control as it was without
@@ -853,7 +854,7 @@ EarlyDie:
 
   Private Sub trNodes_Collapse(ByVal sender As Object, ByVal e As AxTListProLibCtl._DTList8Events_CollapseEvent) Handles trNodes.Collapse
     '-- Data fields populated: vTextRef, itemIndex
-    DragSitem = e.itemIndex
+    trNode = e.itemIndex
     PresEvents(MepId, MepStr, "Collapse")
   End Sub
 
@@ -877,6 +878,7 @@ EarlyDie:
     '-- Data fields populated: x, y, lTargetItem
     KeyX = e.x
     KeyY = e.y
+    DragTitem = e.lTargetItem
     PresEvents(MepId, MepStr, "Drag")
   End Sub
 

@@ -32,6 +32,23 @@ Public Class StdPresTests
     End Sub
 
     <Fact>
+    Public Sub CollapseSetsCurrentADropRecordsItsTargetAndLevelPopsItsIndex()
+        Results(MepTests.OpenPres & "'a' -1 X.Add 'b' 0 X.Add 'c' -1 X.Add true 0 X.!Expanded 1 X.!DragMode")
+        Dim frm As Robot.StdPres = MepTests.PresForm()
+        MepTests.Click(frm, 2)
+        ' A press on the box of a, which is open, closes it.
+        OnUi(Sub() frm.trNodes.GetType().GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm.trNodes, {New MouseEventArgs(MouseButtons.Left, 1, 5, 3, 0)}))
+        Assert.Equal({"0"}, Results("X._Current"))
+        ' a dragged onto c, the second line now.
+        MepTests.Mouse(frm, 0, "OnMouseDown")
+        MepTests.Mouse(frm, 1, "OnMouseMove", "OnMouseUp")
+        Assert.Equal("2", Results("X._Drags")(1))
+        Assert.Empty(Results("2 X.Level"))
+        Assert.Same(OnUi(Function() frm.trNodes.LevelDefs.Item(2)), frm.Lever)
+        Results(ClosePres)
+    End Sub
+
+    <Fact>
     Public Sub OffAndOnNestAndAClickWhileOffReachesNoHandler()
         Results(MepTests.OpenPres & "0 !clicks 'a' -1 X.Add 'Pres|^NodeClick|+clicks !z' Mep.Decode")
         Dim frm As Robot.StdPres = MepTests.PresForm()
