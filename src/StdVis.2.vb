@@ -83,7 +83,7 @@ Partial Public Class StdVis
 		VirRaiseEvent(ImaskAlt, IdataAlt, &H100000, "Down", CStr(VLSTALT.Tag), 226, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VLST_MouseMoveEvent(ByVal eventSender As Object, ByVal eventArgs As AxLEADImgListLib._LEADImgListEvents_MouseMoveEvent) Handles VLST.MouseMoveEvent
-		VirRaiseEvent(ImaskVu, IdataVu, &H200000, "Move", CStr(VLST.Tag), 227, 0, 0, 0, 0)
+		VirRaiseEvent(ImaskVu, IdataVu, &H200000, "Move", CStr(VLST.Tag), 227, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VLSTALT_MouseMoveEvent(ByVal eventSender As Object, ByVal eventArgs As AxLEADImgListLib._LEADImgListEvents_MouseMoveEvent) Handles VLSTALT.MouseMoveEvent
 		VirRaiseEvent(ImaskAlt, IdataAlt, &H200000, "Move", CStr(VLSTALT.Tag), 228, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)

@@ -41,6 +41,13 @@ Public Class ViewTests
                                  Click(v.VU)
                                  Return Robot.MepDist.MepStack.Count
                              End Function))
+
+        ' A move over the image list queues its button for the engine.
+        Results("2097152 0 Vu.Mask")
+        Assert.StartsWith("1 'Move' ", OnUi(Function()
+                                                GetType(Control).GetMethod("OnMouseMove", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v.VLST, {New MouseEventArgs(MouseButtons.Left, 0, 4, 4, 0)})
+                                                Return CStr(Robot.MepDist.MepStack.Idx(Robot.MepDist.MepStack.Count))
+                                            End Function))
         Results("'Look' Mep.End 'pic' Mep./")
         Assert.True(OnUi(Function() v.IsDisposed))
     End Sub
