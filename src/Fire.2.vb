@@ -72,7 +72,7 @@ Partial Public Class Fire
 		Dim ProcessHandle As Integer
 		Dim theProcessID As Integer
 		theProcessID = GetCurrentProcessId()
-		ProcessHandle = OpenProcess(64, -1, theProcessID)
+		ProcessHandle = OpenProcess(&H200, -1, theProcessID)
 		
 		' If the process cannot be opened, the result stays at its default of False.
 		If ProcessHandle = 0 Then
