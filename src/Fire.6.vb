@@ -681,6 +681,8 @@ DoErr:
         nadir2.SetValue(keyer, keydat)
         SetRkey = Err.Number
         On Error GoTo 0
+        nadir2.Close()
+        nadir1.Close()
 
     End Function
 
@@ -692,6 +694,8 @@ DoErr:
         nadir2.SetValue(keyer, keydat)
         SetNkey = Err.Number
         On Error GoTo 0
+        nadir2.Close()
+        nadir1.Close()
 
     End Function
 
@@ -707,6 +711,8 @@ DoErr:
         On Error Resume Next
         GetRkey = nadir2.GetValue(keyer)
         On Error GoTo 0
+        nadir2.Close()
+        nadir1.Close()
 
     End Function
 
@@ -719,6 +725,8 @@ DoErr:
         On Error Resume Next
         GetNkey = nadir2.GetValue(keyer)
         On Error GoTo 0
+        nadir2.Close()
+        nadir1.Close()
 
     End Function
 

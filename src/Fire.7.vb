@@ -317,6 +317,8 @@ L9:     If Erring(Err.Number, Err.Source & "/Sysx Support/" & verber, Err.Descri
                 On Error Resume Next
                 string1 = SoftKey.GetValue(S)
                 On Error GoTo 0
+                SoftKey.Close()
+                SoftBin.Close()
                 PushStr(string1)
             Case Else
                 SupReg = False

@@ -212,6 +212,7 @@ Partial Public Class Photon
             DictToLong = StringToHash(inputStr) ' try it as a simple string value
         End If
         On Error GoTo 0
+        CurrentRecordset.Close()
         CurrentRecordset = Nothing
     End Function
     Function StrToLong(ByVal inputStr As String) As Long
@@ -279,6 +280,7 @@ Partial Public Class Photon
             LongToDict = HashToString(inputLong)
         End If
         On Error GoTo 0
+        CurrentRecordset.Close()
         CurrentRecordset = Nothing
     End Function
     Public Function LongToStr(ByVal inputLong As Long, ByVal keyType As String) As String

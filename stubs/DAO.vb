@@ -88,6 +88,11 @@ Namespace DAO
             Return New Recordset(table)
         End Function
 
+        ''' <summary>Lets the current row go; the recordset is not used after this.</summary>
+        Public Sub Close()
+            current = Nothing
+        End Sub
+
         Public Property Index() As String
             Get
                 Return indexName
