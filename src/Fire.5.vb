@@ -109,7 +109,7 @@ Partial Public Class Fire
             Case "FileAtEnd"
                 long1 = PopLong
                 On Error Resume Next
-                long2 = -1
+                logic1 = True
                 logic1 = EOF(long1)
                 On Error GoTo Errors
                 PushLogical(logic1)

@@ -492,7 +492,7 @@ Public Class StdPres
             nodetext = PopObject()
             ' An empty key clears the sort key slot instead of storing an empty string.
             If Len(nodetext) = 0 Then
-              CType(trNodes.Node(nodekey), TListProLibCtl.TListNode).SortingKey(long1) = VariantType.Empty
+              CType(trNodes.Node(nodekey), TListProLibCtl.TListNode).SortingKey(long1) = Nothing
             Else
               CType(trNodes.Node(nodekey), TListProLibCtl.TListNode).SortingKey(long1) = nodetext
             End If
@@ -823,6 +823,7 @@ EarlyDie:
     If GlobalError(Err.Number, Err.Source() & "/StdPres Hub/" & moder & "/" & verber, Err.Description()) Then
       Resume Next
     End If
+    LocalValve = False
     Exit Function
   End Function
 

@@ -305,7 +305,7 @@ Oops:
 		vuresult = Err.Number
 		Resume Next
 	End Function
-	Private Sub VirRaiseEvent(ByRef imasker As Integer, ByRef idater As Integer, ByVal imasked As Integer, ByVal evtype As String, ByVal tagger As String, ByVal claimer As Byte, Optional ByVal Button As Integer = 0, Optional ByVal Shift As Integer = 0, Optional ByVal X As Single = 0, Optional ByVal Y As Single = 0)
+	Private Sub VirRaiseEvent(ByRef imasker As Integer, ByRef idater As Integer, ByVal imasked As Integer, ByVal evtype As String, ByVal tagger As String, ByVal claimer As Byte, Optional ByVal Button As Object = Nothing, Optional ByVal Shift As Object = Nothing, Optional ByVal X As Single = 0, Optional ByVal Y As Single = 0)
 		
 		Dim mevvr As MouReport
 		Dim yokey As System.Drawing.Point
