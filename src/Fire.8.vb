@@ -586,11 +586,12 @@ ZipFault:
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        ' Disabled first so each enable gives a single tick. Run resumes the text at Position.
+        ' Disabled first so each enable gives a single tick. Resuming goes on with the text at
+        ' Position, and with its caller's text once that is used up.
         Timer1.Enabled = False
         ActingValve = False
 
-        Run(Mid(Verb, Position))
+        Resuming(Verb, Position)
     End Sub
 
     Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer2.Tick

@@ -47,6 +47,9 @@ Public Class VerbTests
         Assert.Equal("", OnUi(Function() f.GetValue("fb")))
         Assert.True(WaitFor(Function() f.GetValue("fb") = "b"))
         Assert.False(Robot.Deploy.ActingValve)
+        ' A freeze that ends a called block goes on with the caller's text.
+        Results("'' !fa {100 freeze} 1 )( 'a' !fa")
+        Assert.True(WaitFor(Function() f.GetValue("fa") = "a"))
     End Sub
 
     <Fact>
