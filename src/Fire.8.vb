@@ -174,7 +174,7 @@ ZipFault:
 
         ' Row 0 is the root, so the search starts at 1, and a pool holding only the root yields 0.
         If mepPool.ListCount > 1 Then
-            n = mepPool.FindValue(CStr(mepnum), EFindFlags.ffPartialCompare, 1, mepPool.ListCount - 1, "_Number")
+            n = mepPool.FindValue(CStr(mepnum), 0, 1, mepPool.ListCount - 1, "_Number")
         Else
         End If
 
@@ -413,7 +413,7 @@ ZipFault:
         Dim idxer As Long = 0
 
         If mepPool.ListCount > 1 Then
-            idxer = mepPool.FindValue(meps, EFindFlags.ffPartialCompare, 1, mepPool.ListCount - 1, "_Mep")
+            idxer = mepPool.FindValue(meps, 0, 1, mepPool.ListCount - 1, "_Mep")
         End If
 
         Return idxer
@@ -423,7 +423,7 @@ ZipFault:
         Dim mepnum As Long
         Dim mepchld As ITListNode
 
-        mepnum = mepPool.FindValue(mepfam, EFindFlags.ffPartialCompare, 1, mepPool.ListCount - 1, "_Mep")
+        mepnum = mepPool.FindValue(mepfam, 0, 1, mepPool.ListCount - 1, "_Mep")
         If mepnum > 0 Then
             ' Repeats until the family node has no children.
             Do While mepPool.Node(mepnum).ChildrenCount > 0
@@ -438,7 +438,7 @@ ZipFault:
     Public Sub MepRemove(ByVal mepfam As String)
         Dim mepnum As Long
 
-        mepnum = mepPool.FindValue(mepfam, EFindFlags.ffPartialCompare, 1, mepPool.ListCount - 1, "_Mep")
+        mepnum = mepPool.FindValue(mepfam, 0, 1, mepPool.ListCount - 1, "_Mep")
         If mepnum > 0 Then
             mepPool.RemoveItem(mepnum)
         Else
@@ -475,7 +475,7 @@ ZipFault:
         Dim meps As String = mepfamil & "|" & mepname
         Dim metd As Long = 0
         If mepPool.ListCount > 1 Then
-            metd = mepPool.FindValue(meps, EFindFlags.ffPartialCompare, 1, mepPool.ListCount - 1, "_Mep")
+            metd = mepPool.FindValue(meps, 0, 1, mepPool.ListCount - 1, "_Mep")
         End If
         If metd > 0 Then
             mepPool.Node(metd).Values.Item("_Context").Value = contex
@@ -498,7 +498,7 @@ ZipFault:
     Public Function MepFamTr(ByVal mepfamil As String) As Long
         Dim metd As Long
         Dim mepnum As Long
-        metd = mepPool.FindValue(mepfamil, EFindFlags.ffPartialCompare, 1, mepPool.ListCount - 1, "_Mep")
+        metd = mepPool.FindValue(mepfamil, 0, 1, mepPool.ListCount - 1, "_Mep")
         If metd > 0 Then
             mepnum = metd
         Else
@@ -536,7 +536,7 @@ ZipFault:
 
         mepnum = MepFamTr(mepfamil)
 
-        metd = mepPool.FindValue(meps, EFindFlags.ffPartialCompare, 1, mepPool.ListCount - 1, "_Mep")
+        metd = mepPool.FindValue(meps, 0, 1, mepPool.ListCount - 1, "_Mep")
         If metd > 0 Then
         Else
             mepPool.Node(mepnum).Add(mepname, ENodeRelation.nrChild)

@@ -77,6 +77,18 @@ Public Class MepTests
     End Sub
 
     <Fact>
+    Public Sub AFamilyWhoseNameBeginsAnotherKeepsItsOwnForm()
+        Results("-1 Mep.!Mep 'Side2' with 'StdPres' Mep.Start -1 Mep.!Mep 'Side' with 'StdPres' Mep.Start")
+        Dim other As Form = OnUi(Function() Program.Fire.MepFormed("Side2"))
+        Dim side As Form = OnUi(Function() Program.Fire.MepFormed("Side"))
+        Assert.NotSame(other, side)
+        Results("'Side2' Mep.End '' with")
+        Assert.True(other.IsDisposed)
+        Assert.False(side.IsDisposed)
+        Results("'Side' Mep.End")
+    End Sub
+
+    <Fact>
     Public Sub VerbsOfAFamilyWithoutAFormAreErrors()
         Assert.False(Runs("'Nohub|_Listed' Mep.Action"))
         Assert.Equal("-995", Robot.ErrorManager.GlobalReporter)
