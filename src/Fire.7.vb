@@ -134,6 +134,7 @@ L9:     If Erring(Err.Number, Err.Source & "/MEP Support/" & verbsuf, Err.Descri
                 ' Reads the stored value back so WorkingBin matches the registry, then points
                 ' ActBin at the versioned subfolder.
                 WorkingBin = GetRkey("Bin")
+                If Strings.Right(WorkingBin, 1) <> "\" Then WorkingBin = WorkingBin & "\"
                 HasBin = True
                 VerBin = WorkingBin & CoreVersion & "\"
                 HasVer = True
