@@ -229,7 +229,7 @@ Partial Public Class Fire
                             ' The look state is saved as a call ending in "relook" before it is
                             ' reset; the anchor must come first, then the three flags in this
                             ' order.
-                            PushCall("""" & LookAnchor & """ " & Logic(LookTriggered) & " " & Logic(LookThru) & " " & Logic(LookInline) & " relook", 1)
+                            PushCall("""" & Replace(LookAnchor, """", """""") & """ " & Logic(LookTriggered) & " " & Logic(LookThru) & " " & Logic(LookInline) & " relook", 1)
                             LookInline = False
                             LookAnchor = PopObject()
                             LookCount = 0

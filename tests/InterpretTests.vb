@@ -48,6 +48,7 @@ Public Class InterpretTests
         Assert.Equal({"2", "3", "True"}, Results("'no' < |yes 1 |no 2 ~ |other 3 >"))
         Assert.Equal({"a", "b", "c", "3"}, Results("'' ^ < |a |b |c >"))
         Assert.Equal({"in", "True", "out", "True"}, Results("'a' < |a 'b' [ |b 'in' ] 'out' >"))
+        Assert.Equal({"a""", "in", "True", "out", "True"}, Results("'a""' < | true | 'b' [ |b 'in' ] 'out' >"))
     End Sub
 
     <Fact>
