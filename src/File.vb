@@ -77,7 +77,15 @@ Errors:
     ''' </summary>
     Public Sub FlexGo(ByVal path As String, ByVal tail As String)
         ' Read in the ANSI code page, like an @file@ include.
-        Fire.Run(FileIO.FileSystem.ReadAllText(path, System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)) & tail)
+        Fire.Run(FileIO.FileSystem.ReadAllText(path, Ansi()) & tail)
     End Sub
+
+    ''' <summary>
+    ''' The ANSI code page, the one Asc reads characters in: script files and the files of the text
+    ''' verbs are read and written in it.
+    ''' </summary>
+    Public Function Ansi() As System.Text.Encoding
+        Return System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)
+    End Function
 
 End Module

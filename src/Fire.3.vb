@@ -331,7 +331,7 @@ Partial Public Class Fire
 
                             ' The file is read in the ANSI code page that Asc uses, so its curly
                             ' quotes and en dashes reach their cases.
-                            If Len(FileProc) > 0 Then Verb = Microsoft.VisualBasic.FileIO.FileSystem.ReadAllText(FileProc, System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage))
+                            If Len(FileProc) > 0 Then Verb = Microsoft.VisualBasic.FileIO.FileSystem.ReadAllText(FileProc, Ansi())
                             On Error GoTo L6
 
                         End If

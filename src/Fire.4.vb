@@ -144,7 +144,7 @@ Partial Public Class Fire
                 string2 = ""
                 ' A missing or unreadable file pushes "", the same as an empty file.
                 On Error Resume Next
-                string2 = FileIO.FileSystem.ReadAllText(string1, System.Text.Encoding.ASCII)
+                string2 = FileIO.FileSystem.ReadAllText(string1, Ansi())
                 On Error GoTo problem
                 PushObject(string2)
 
@@ -152,12 +152,12 @@ Partial Public Class Fire
                 ' The top of the stack is the path and the text lies below it.
                 string2 = PopObject()
                 string1 = PopObject()
-                FileIO.FileSystem.WriteAllText(string2, string1, False, System.Text.Encoding.ASCII)
+                FileIO.FileSystem.WriteAllText(string2, string1, False, Ansi())
 
             Case "append"
                 string2 = PopObject()
                 string1 = PopObject()
-                FileIO.FileSystem.WriteAllText(string2, string1, True, System.Text.Encoding.ASCII)
+                FileIO.FileSystem.WriteAllText(string2, string1, True, Ansi())
 
 
             Case "xmethods"

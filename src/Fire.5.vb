@@ -89,14 +89,14 @@ Partial Public Class Fire
                 ' Cleared first so a read that fails under Resume Next pushes an empty string, not
                 ' the previous file's text.
                 string5 = ""
-                string5 = FileIO.FileSystem.ReadAllText(string4, System.Text.Encoding.ASCII)
+                string5 = FileIO.FileSystem.ReadAllText(string4, Ansi())
                 On Error GoTo Errors
                 PushObject(string5)
             Case "!Entire"
                 string4 = PopObject
                 string5 = PopObject
                 On Error Resume Next
-                FileIO.FileSystem.WriteAllText(string4, string5, False, System.Text.Encoding.ASCII)
+                FileIO.FileSystem.WriteAllText(string4, string5, False, Ansi())
                 On Error GoTo Errors
 
             Case "FileAppend"

@@ -36,8 +36,8 @@ Public Class FileTests
 
     <Fact>
     Public Sub EntireAndReadWriteAppendWithMissingFilesGivingEmpty()
-        Assert.Equal({"hello", ""}, Results("'hello' " & Q("e.txt") & "File.!Entire " & Q("e.txt") & "File._Entire " & Q("none.txt") & "File._Entire"))
-        Assert.Equal({"abcdef", ""}, Results("'abc' " & Q("e.txt") & "write 'def' " & Q("e.txt") & "append " & Q("e.txt") & "read " & Q("none.txt") & "read"))
+        Assert.Equal({"héllo", ""}, Results("'héllo' " & Q("e.txt") & "File.!Entire " & Q("e.txt") & "File._Entire " & Q("none.txt") & "File._Entire"))
+        Assert.Equal({"àbcdef", ""}, Results("'àbc' " & Q("e.txt") & "write 'def' " & Q("e.txt") & "append " & Q("e.txt") & "read " & Q("none.txt") & "read"))
     End Sub
 
     <Fact>

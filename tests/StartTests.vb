@@ -53,7 +53,7 @@ Public Class StartTests
     <Fact>
     Public Sub PathArgumentsRunItemdropWithTheirList()
         Dim dropped As String = Started("a.txt ""b c.txt""", "itemdrop.txt", "drops !Dropped !Drops _Drops '{out}' write System.Exit", Nothing)
-        Assert.Equal("?b c.txt? ?a.txt? ", dropped)
+        Assert.Equal(ChrW(&H2018) & "b c.txt" & ChrW(&H2019) & " " & ChrW(&H2018) & "a.txt" & ChrW(&H2019) & " ", dropped)
     End Sub
 
     ''' <summary>
@@ -74,7 +74,7 @@ Public Class StartTests
         Using run As Process = Process.Start(start)
             Assert.True(run.WaitForExit(60000), "the program did not end")
         End Using
-        Return IO.File.ReadAllText(out)
+        Return IO.File.ReadAllText(out, System.Text.Encoding.GetEncoding(1252))
     End Function
 
 End Class
