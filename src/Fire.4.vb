@@ -509,13 +509,13 @@ problem:
         Dim list2() As String = list1
         Dim long2 As Long = 0
         Dim strlister As String = ""
-        ' Everything before the last "\" is the directory and the rest is the file mask. With no
+        ' Everything up to the last "\" is the directory and the rest is the file mask. With no
         ' "\", the current directory is used.
         [long] = flister.LastIndexOf("\")
         If [long] < 0 Then
             'no path
         Else
-            strlister = Strings.Left(flister, [long])
+            strlister = Strings.Left(flister, [long] + 1)
         End If
 
         If Len(strlister) = 0 Then strlister = System.IO.Directory.GetCurrentDirectory()

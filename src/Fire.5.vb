@@ -53,7 +53,7 @@ Partial Public Class Fire
                 long1 = string1.LastIndexOf("\")
                 If long1 < 0 Then
                 Else
-                    string2 = Strings.Left(string1, long1)
+                    string2 = Strings.Left(string1, long1 + 1)
                 End If
                 ' A pattern with no folder part, such as "*.txt", searches the current directory.
                 If Len(string2) = 0 Then

@@ -26,6 +26,8 @@ Public Class FileTests
                      Results(Q("*.txt") & "'' File.List " & Q("*.txt") & "'Reverse' File.List " & Q("*.zzz") & "'' File.List"))
         Assert.Equal({a, b, c, ""}, Results(Q("*.txt") & "File.DirOpen !h _h File.DirNext _h File.DirNext _h File.DirNext _h File.DirClose"))
         Assert.Equal({"0"}, Results(Q("*.zzz") & "File.DirOpen"))
+        ' A pattern in the root looks in the root, not in the current folder.
+        Assert.Equal({"0", ""}, Results("'" & Robot.Deploy.ApplicPath & "' System.Chdir '\Robot.exe' File.DirOpen '\Robot.exe' '' File.List"))
         Assert.False(Runs(Q("*.txt") & "File.DirOpen !h !first _h File.DirClose _h File.DirNext"))
         ' The families with no verbs of their own end on the "could not interpret" error.
         For Each unknown As String In {"Data.x", "Win.x", "File.x"}
