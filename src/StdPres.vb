@@ -828,9 +828,9 @@ EarlyDie:
   End Function
 
   Private Sub trNodes_AfterEditing(ByVal sender As Object, ByVal e As AxTListProLibCtl._DTList8Events_AfterEditingEvent) Handles trNodes.AfterEditing
-    ' No "Edited" event is raised when the converted text equals the node's current text, so the
-    ' engine only hears about real changes.
-    If e.vConvertedText = CType(trNodes.Node(e.itemIndex), TListProLibCtl.ITListNode)._Text Then
+    ' No "Edited" event is raised when the converted text equals the node's current text, case
+    ' and all, so the engine only hears about real changes.
+    If StrComp(e.vConvertedText, CType(trNodes.Node(e.itemIndex), TListProLibCtl.ITListNode)._Text, CompareMethod.Binary) = 0 Then
       Exit Sub
     End If
     trNode = e.itemIndex

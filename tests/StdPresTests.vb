@@ -49,6 +49,22 @@ Public Class StdPresTests
     End Sub
 
     <Fact>
+    Public Sub ARenameThatOnlyChangesCaseIsAnEdit()
+        Results(MepTests.OpenPres & "'a' -1 X.Add")
+        Dim frm As Robot.StdPres = MepTests.PresForm()
+        MepTests.Click(frm, 0)
+        OnUi(Sub()
+                 Dim list As Control = frm.trNodes
+                 list.GetType().GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(list, {New KeyEventArgs(Keys.F2)})
+                 Dim box As TextBox = list.Controls.OfType(Of TextBox)().First()
+                 box.Text = "A"
+                 box.GetType().GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(box, {New KeyPressEventArgs(ChrW(13))})
+             End Sub)
+        Assert.Equal({"A", "A"}, Results("X._Edits"))
+        Results(ClosePres)
+    End Sub
+
+    <Fact>
     Public Sub OffAndOnNestAndAClickWhileOffReachesNoHandler()
         Results(MepTests.OpenPres & "0 !clicks 'a' -1 X.Add 'Pres|^NodeClick|+clicks !z' Mep.Decode")
         Dim frm As Robot.StdPres = MepTests.PresForm()
