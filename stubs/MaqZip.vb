@@ -1,7 +1,7 @@
 ' Stand-in for the MaqZip zip ActiveX control (namespaces AxBWZipCompress303 and
 ' BWZipCompress303) that Fire hosts as MaqZip1 and drives through the Zip. verbs (ActZip in
-' Fire.8.vb, the ZipFileInformation handler in Fire.9.vb). It is not the maker's control: it is a
-' small replacement written from those callers, doing the work with System.IO.Compression.
+' Fire.Mep.vb, the ZipFileInformation handler in Fire.Events.vb). It is not the maker's control: it
+' is a small replacement written from those callers, doing the work with System.IO.Compression.
 '
 ' ZipCompress(pathname, srcname, zipname, destname, options)
 '   Puts the files matching the mask srcname ("" = all) found in the folder pathname into the

@@ -1,6 +1,6 @@
-' Stand-in for the Windows Script Host shell object "WScript.Shell" that Fire.7.vb (SupShell) makes
-' with CreateObject("WScript.Shell") to make shortcuts. It is a small replacement written from that
-' caller, not the real object: a shortcut is kept as a plain text file of its properties, one
+' Stand-in for the Windows Script Host shell object "WScript.Shell" that Fire.Families.vb (SupShell)
+' makes with CreateObject("WScript.Shell") to make shortcuts. It is a small replacement written from
+' that caller, not the real object: a shortcut is kept as a plain text file of its properties, one
 ' "Name=value" line each.
 
 Namespace WScript

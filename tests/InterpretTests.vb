@@ -1,7 +1,7 @@
 Option Strict Off
 
 ''' <summary>
-''' The script language, case by case, with the worked examples of Fire.3.vb's comments.
+''' The script language, case by case, with the worked examples of Fire.Interpret.vb's comments.
 ''' </summary>
 Public Class InterpretTests
 
