@@ -16,8 +16,8 @@ Partial Public Class Fire
 
             Case "active" 'Get Current Form NAME AND CONTROL INFO ****
 
-                string4 = CStr("")
-                string5 = CStr("")
+                string4 = ""
+                string5 = ""
 
                 ' When there is no active form or control, the error is skipped and an empty
                 ' string is pushed.

@@ -89,17 +89,17 @@ Public Class StdPres
             nodekey = PopLong()
             PushObject(CType(trNodes.Node(nodekey).Parent, TListProLibCtl.ITListNode).EnumIndex)
           Case "ActCell"
-            If CType(Grider, TListProLibCtl.TListGrid).ActiveCell Is Nothing Then
+            If Grider.ActiveCell Is Nothing Then
               ' -1, -1 means no active cell. Otherwise the row is pushed first and the column
               ' last.
               PushObject(-1)
               PushObject(-1)
             Else
-              PushObject(CType(Grider, TListProLibCtl.TListGrid).ActiveCell.Row)
-              PushObject(CType(Grider, TListProLibCtl.TListGrid).ActiveCell.Col)
+              PushObject(Grider.ActiveCell.Row)
+              PushObject(Grider.ActiveCell.Col)
             End If
           Case "ActRow"
-            PushObject(CType(Grider, TListProLibCtl.TListGrid).ActiveRow.ToString)
+            PushObject(Grider.ActiveRow.ToString)
           Case "Below"
             nodekey = PopLong()
             long1 = CType(trNodes.Node(nodekey), TListProLibCtl.ITListNode).ChildrenCount
@@ -114,22 +114,22 @@ Public Class StdPres
             PushObject(long2)
             PushObject(long1)
           Case "Cell"
-            PushObject(CType(Celler, TListProLibCtl.TListGridCell).Value.ToString)
+            PushObject(Celler.Value.ToString)
           Case "Cell?"
             long2 = PopLong()
             long1 = PopLong()
             ' Pops the column first, so the caller pushes the row and then the column.
-            PushLogical(CType(Grider, TListProLibCtl.TListGrid).HasCell(long1, long2))
+            PushLogical(Grider.HasCell(long1, long2))
           Case "CellH"
-            PushObject(CType(Celler, TListProLibCtl.TListGridCell).Height)
+            PushObject(Celler.Height)
           Case "CellW"
-            PushObject(CType(Celler, TListProLibCtl.TListGridCell).Width)
+            PushObject(Celler.Width)
           Case "CellX"
-            PushObject(CType(Celler, TListProLibCtl.TListGridCell).Left)
+            PushObject(Celler.Left)
           Case "CellY"
-            PushObject(CType(Celler, TListProLibCtl.TListGridCell).Top)
+            PushObject(Celler.Top)
           Case "Check"
-            PushObject(CLng(CType(Celler, TListProLibCtl.TListGridCell).CheckboxValue))
+            PushObject(CLng(Celler.CheckboxValue))
           Case "Checked"
             nodekey = PopLong()
             PushObject(CType(trNodes.Node(nodekey), TListProLibCtl.ITListNode).CheckboxValue)
@@ -138,11 +138,11 @@ Public Class StdPres
             PushObject(CType(trNodes.ItemForeColor(nodekey), Int32))
             PushObject(CType(trNodes.ItemBackColor(nodekey), Int32))
           Case "Cols"
-            PushObject(CType(Grider, TListProLibCtl.TListGrid).Cols)
+            PushObject(Grider.Cols)
           Case "ColW"
-            PushObject(CType(coler, TListProLibCtl.TListColDef).Width)
+            PushObject(coler.Width)
           Case "Cvalue"
-            PushObject(CType(coler, TListProLibCtl.TListColDef).ValueName)
+            PushObject(coler.ValueName)
           Case "Enum"
             nodekey = PopLong()
             PushObject(CType(trNodes.Node(nodekey), TListProLibCtl.ITListNode).EnumIndex)
@@ -170,9 +170,9 @@ Public Class StdPres
             End If
           Case "Grow"
             long1 = PopLong()
-            PushObject(CType(Grider, TListProLibCtl.TListGrid).RowToItemIndex(long1))
+            PushObject(Grider.RowToItemIndex(long1))
           Case "Grows"
-            PushObject(CType(Grider, TListProLibCtl.TListGrid).Rows)
+            PushObject(Grider.Rows)
           Case "Hwnd"
             PushObject(trNodes.Handle.ToInt32)
           Case "Index"
@@ -207,16 +207,16 @@ Public Class StdPres
           Case "Roots"
             PushObject(CType(trNodes.Root.Count(), Int32))
           Case "RtitleW"
-            PushObject(CType(Grider, TListProLibCtl.TListGrid).RowTitlesWidth)
+            PushObject(Grider.RowTitlesWidth)
           Case "Selected"
             nodekey = PopLong()
             PushLogical(CType(trNodes.Node(nodekey), TListProLibCtl.ITListNode).Selected)
           Case "SelC"
-            PushLogical(CType(coler, TListProLibCtl.TListColDef).Selected)
+            PushLogical(coler.Selected)
           Case "SelD"
-            PushLogical(CType(Celler, TListProLibCtl.TListGridCell).Selected)
+            PushLogical(Celler.Selected)
           Case "SelR"
-            PushLogical(CType(rower, TListProLibCtl.TListRowDef).Selected)
+            PushLogical(rower.Selected)
           Case "Tag"
             nodekey = PopLong()
             PushObject(CheckNull(CType(trNodes.ItemTag(nodekey), Object)))
@@ -234,7 +234,7 @@ Public Class StdPres
             If nodekey < 0 Then
               PushObject(CheckNull(trNodes.FullItemString(long1)))
             Else
-              PushObject(CheckNull(CType(Grider, TListProLibCtl.TListGrid).FullRowString(long1)))
+              PushObject(CheckNull(Grider.FullRowString(long1)))
             End If
           Case "Valued"
             nodekey = PopLong()
@@ -295,29 +295,29 @@ Public Class StdPres
           Case "Cact"
             long2 = PopLong()
             long1 = PopLong()
-            CType(Grider, TListProLibCtl.TListGrid).Activate(long1, long2)
+            Grider.Activate(long1, long2)
           Case "Cell"
-            CType(CType(Celler, TListProLibCtl.TListGridCell).Value, TListProLibCtl.TListValue).Value = PopObject
+            CType(Celler.Value, TListProLibCtl.TListValue).Value = PopObject
           Case "Dpic"
             nodetext = PopObject
             ' An empty path clears the picture. Any other text is loaded as an image file, and a
             ' missing file raises an error that goes to EarlyDie.
             If Len(nodetext) > 0 Then
-              CType(Defer, TListProLibCtl.TListCellDef).Picture = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
+              Defer.Picture = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
             Else
-              CType(Defer, TListProLibCtl.TListCellDef).Picture = Nothing
+              Defer.Picture = Nothing
             End If
           Case "Dsel"
             nodetext = PopObject
             If Len(nodetext) > 0 Then
-              CType(Defer, TListProLibCtl.TListCellDef).PictureSelected = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
+              Defer.PictureSelected = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
             Else
-              CType(Defer, TListProLibCtl.TListCellDef).PictureSelected = Nothing
+              Defer.PictureSelected = Nothing
             End If
           Case "CellRtf"
-            CType(Defer, TListProLibCtl.TListCellDef).RTFStyle = CType(PopObject, TListProLibCtl.ERTFStyle)
+            Defer.RTFStyle = CType(PopObject, TListProLibCtl.ERTFStyle)
           Case "Check"
-            CType(Celler, TListProLibCtl.TListGridCell).CheckboxValue = PopObject
+            Celler.CheckboxValue = PopObject
           Case "Checked"
             nodekey = PopLong()
             CType(trNodes.Node(nodekey), TListProLibCtl.TListNode).CheckboxValue = PopObject
@@ -328,17 +328,17 @@ Public Class StdPres
             trNodes.ItemBackColor(nodekey) = PopLong()
             trNodes.ItemForeColor(nodekey) = PopLong()
           Case "Cols"
-            CType(Grider, TListProLibCtl.TListGrid).Cols = PopLong()
+            Grider.Cols = PopLong()
           Case "ColW"
-            CType(coler, TListProLibCtl.TListColDef).Width = PopLong()
+            coler.Width = PopLong()
           Case "Current"
             trNodes.ListIndex = PopObject
           Case "Cvalue"
-            CType(coler, TListProLibCtl.TListColDef).ValueName = PopObject
+            coler.ValueName = PopObject
           Case "Cvisible"
-            CType(coler, TListProLibCtl.TListColDef).Visible = PopLogic()
+            coler.Visible = PopLogic()
           Case "Dactive"
-            CType(Defer, TListProLibCtl.TListCellDef).Activatable = PopLong()
+            Defer.Activatable = PopLong()
           Case "DefAlign"
             CType(trNodes.DefItemCellDef, TListProLibCtl.TListCellDef).Alignment = PopLong()
           Case "DefBack"
@@ -350,9 +350,9 @@ Public Class StdPres
           Case "DefRtf"
             CType(trNodes.DefItemCellDef, TListProLibCtl.TListCellDef).RTFStyle = PopLong()
           Case "Dformat"
-            CType(Defer, TListProLibCtl.TListCellDef).PictureAlignment = PopLong()
-            CType(Defer, TListProLibCtl.TListCellDef).TextAlignment = PopLong()
-            CType(Defer, TListProLibCtl.TListCellDef).Format = PopObject()
+            Defer.PictureAlignment = PopLong()
+            Defer.TextAlignment = PopLong()
+            Defer.Format = PopObject()
           Case "DragMode"
             trNodes.AutoDragMode = PopLong()
           Case "Expanded"
@@ -381,18 +381,18 @@ Public Class StdPres
               trNodes.ItemHasGrid(nodekey) = PopLogic()
             End If
           Case "Grows"
-            CType(Grider, TListProLibCtl.TListGrid).Rows = PopLong()
+            Grider.Rows = PopLong()
           Case "Gsort"
             long1 = PopLong()
-            CType(Grider, TListProLibCtl.TListGrid).SortingStyle(long1) = PopLong()
+            Grider.SortingStyle(long1) = PopLong()
           Case "Gsorted"
-            CType(Grider, TListProLibCtl.TListGrid).Sorted = PopLong()
+            Grider.Sorted = PopLong()
           Case "Gsorting"
             long1 = PopLong()
-            CType(Grider, TListProLibCtl.TListGrid).SortingKey(long1) = PopObject()
+            Grider.SortingKey(long1) = PopObject()
           Case "GsortOrder"
             long1 = PopLong()
-            CType(Grider, TListProLibCtl.TListGrid).SortingMethod(long1) = PopObject
+            Grider.SortingMethod(long1) = PopObject
           Case "Hidden"
             nodekey = PopLong()
             CType(trNodes.Node(nodekey), TListProLibCtl.ITListNode).Visible = PopLogic()
@@ -432,15 +432,15 @@ Public Class StdPres
             trNodes.TreeLinesStyle = PopLong()
           Case "Lsort"
             long1 = PopLong()
-            CType(Lever, TListProLibCtl.TListLevelDef).SortingStyle(long1) = PopLong()
+            Lever.SortingStyle(long1) = PopLong()
           Case "Lsorted"
-            CType(Lever, TListProLibCtl.TListLevelDef).Sorted = PopLong()
+            Lever.Sorted = PopLong()
           Case "Lsorting"
             long1 = PopLong()
-            CType(Lever, TListProLibCtl.TListLevelDef).SortingKey(long1) = PopObject()
+            Lever.SortingKey(long1) = PopObject()
           Case "LsortOrder"
             long1 = PopLong()
-            CType(Lever, TListProLibCtl.TListLevelDef).SortingMethod(long1) = PopObject
+            Lever.SortingMethod(long1) = PopObject
           Case "Mark"
             nodekey = PopLong()
             trNodes.ItemMark(nodekey) = PopLong()
@@ -458,7 +458,7 @@ Public Class StdPres
             nodekey = PopLong()
             trNodes.ItemPMPicType(nodekey) = PopLong()
           Case "RtitleW"
-            CType(Grider, TListProLibCtl.TListGrid).RowTitlesWidth = PopLong()
+            Grider.RowTitlesWidth = PopLong()
           Case "SelColor"
             trNodes.SelForeColor = PopColor()
             trNodes.SelBackColor = PopColor()
@@ -552,54 +552,54 @@ Public Class StdPres
             End If
           Case "AddRow"
             long1 = PopLong()
-            CType(Grider, TListProLibCtl.TListGrid).AddRow(PopObject(), long1)
+            Grider.AddRow(PopObject(), long1)
           Case "Cell"
             long2 = PopLong()
             long1 = PopLong()
             ' Selects the current cell used by the Get and Set cell verbs. Grider must already
             ' point at a grid, for example through "Grid" or "ActGrid".
-            Celler = CType(Grider, TListProLibCtl.TListGrid).Cells(long1, long2)
+            Celler = Grider.Cells(long1, long2)
           Case "CellDef"
-            Defer = CType(Celler, TListProLibCtl.TListGridCell).CellDef
+            Defer = Celler.CellDef
           Case "CellEv"
             ' Cellev holds the cell from the last GridCellActivate event. This makes that cell
             ' current for the cell verbs.
             Celler = Cellev
           Case "CellGrid"
-            Grider = CType(Celler, TListProLibCtl.TListGridCell).Grid
+            Grider = Celler.Grid
           Case "Ckbox"
-            CType(Editor, TListProLibCtl.TListEditInfo).Style = TListProLibCtl.EEditInfoStyle.trInfoCheckbox
-            CType(Editor, TListProLibCtl.TListEditInfo).Editable = TListProLibCtl.EEditable.trEditModeShow
-            Checker = CType(Editor, TListProLibCtl.TListEditInfo).Checkbox
+            Editor.Style = TListProLibCtl.EEditInfoStyle.trInfoCheckbox
+            Editor.Editable = TListProLibCtl.EEditable.trEditModeShow
+            Checker = Editor.Checkbox
           Case "Cking"
-            CType(Checker, TListProLibCtl.TListCheckbox).States = PopLong()
-            CType(Checker, TListProLibCtl.TListCheckbox).Appearance = PopLong()
-            CType(Checker, TListProLibCtl.TListCheckbox).Options = PopLong()
+            Checker.States = PopLong()
+            Checker.Appearance = PopLong()
+            Checker.Options = PopLong()
             nodetext = PopObject
             ' Pictures are popped in the order grayed, checked, unchecked. An empty path leaves
             ' that picture as it was, unlike "Dpic", which clears it.
             If Len(nodetext) > 0 Then
-              CType(Checker, TListProLibCtl.TListCheckbox).GrayedPicture = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
+              Checker.GrayedPicture = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
             End If
             nodetext = PopObject
             If Len(nodetext) > 0 Then
-              CType(Checker, TListProLibCtl.TListCheckbox).CheckedPicture = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
+              Checker.CheckedPicture = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
             End If
             nodetext = PopObject
             If Len(nodetext) > 0 Then
-              CType(Checker, TListProLibCtl.TListCheckbox).UncheckedPicture = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
+              Checker.UncheckedPicture = CType(VB6.ImageToIPicture(New Bitmap(nodetext)), stdole.StdPicture)
             End If
           Case "Clear"
             trNodes.Clear()
           Case "Cmove"
-            CType(coler, TListProLibCtl.TListColDef).MoveTo(PopLong())
+            coler.MoveTo(PopLong())
           Case "ColDef"
-            Defer = CType(coler, TListProLibCtl.TListColDef).CellDef
+            Defer = coler.CellDef
           Case "Column"
             long1 = PopLong()
-            coler = CType(Grider, TListProLibCtl.TListGrid).ColDefs.Item(CInt(long1))
+            coler = Grider.ColDefs.Item(CInt(long1))
           Case "NameCol"
-            coler = CType(Grider, TListProLibCtl.TListGrid).ColDefs.Item(PopObject)
+            coler = Grider.ColDefs.Item(PopObject)
           Case "Default"
             Defer = CType(trNodes.DefItemCellDef, TListProLibCtl.TListCellDef)
           Case "DimWin"
@@ -609,10 +609,10 @@ Public Class StdPres
             long3 = PopLong()
             long2 = PopLong()
             long1 = PopLong()
-            CType(trNodes, AxTListProLibCtl.AxTList).Left = long1
-            CType(trNodes, AxTListProLibCtl.AxTList).Top = long2
-            CType(trNodes, AxTListProLibCtl.AxTList).Width = long3
-            CType(trNodes, AxTListProLibCtl.AxTList).Height = long4
+            trNodes.Left = long1
+            trNodes.Top = long2
+            trNodes.Width = long3
+            trNodes.Height = long4
           Case "Editing"
             long1 = PopLong()
             trNodes.ItemEditText(long1) = PopLong()
@@ -660,10 +660,10 @@ Public Class StdPres
             End If
           Case "Grow"
             long1 = PopLong()
-            rower = CType(Grider, TListProLibCtl.TListGrid).RowDefs.Item(CInt(long1))
+            rower = Grider.RowDefs.Item(CInt(long1))
           Case "Gtitles"
-            CType(Grider, TListProLibCtl.TListGrid).ShowColTitles = PopLogic()
-            CType(Grider, TListProLibCtl.TListGrid).ShowRowTitles = PopLogic()
+            Grider.ShowColTitles = PopLogic()
+            Grider.ShowRowTitles = PopLogic()
           Case "Level"
             long1 = PopLong()
             Lever = trNodes.LevelDefs.Item(long1)
@@ -763,13 +763,13 @@ Public Class StdPres
             nodekey = PopLong()
             trNodes.RemoveItem(nodekey)
           Case "RowDef"
-            Defer = CType(rower, TListProLibCtl.TListRowDef).CellDef
+            Defer = rower.CellDef
           Case "RowEv"
             rower = Rowev
           Case "RowGrid"
-            Grider = CType(rower, TListProLibCtl.TListRowDef).Grid
+            Grider = rower.Grid
           Case "RtitleDef"
-            Defer = CType(Grider, TListProLibCtl.TListGrid).RowTitleCellDef
+            Defer = Grider.RowTitleCellDef
           Case "Save"
             trNodes.SaveData(PopObject)
           Case "CopyItem"
@@ -781,8 +781,8 @@ Public Class StdPres
             Dim v As TListProLibCtl.TListValue
             nodekey = PopLong()
             For Each v In CType(trNodes.Node(nodekey), TListProLibCtl.ITListNode).Values
-              PushObject(CType(v, TListProLibCtl.TListValue).Value)
-              PushObject(CType(v, TListProLibCtl.TListValue).ValueName)
+              PushObject(v.Value)
+              PushObject(v.ValueName)
             Next
             ' Pushes a value then a name for each entry, then the item count, which is twice the
             ' number of values. The caller pops the count first and then that many items.
