@@ -394,11 +394,11 @@ Partial Public Class Fire
 
             Case "viewer"
 
-                dancfpar = PopObject()
+                viewerArg = PopObject()
 
-                If Len(dancfpar) > 0 Then
+                If Len(viewerArg) > 0 Then
 
-                    CurrentViewer = NumOf(dancfpar)
+                    CurrentViewer = NumOf(viewerArg)
 
                     If CurrentViewer > 0 Then
 
@@ -415,11 +415,11 @@ Partial Public Class Fire
                     On Error GoTo 0
 
                     ' Reading with an empty argument returns the viewer once, then clears it to 0.
-                    dancfpar = Me(CurrentViewer)
+                    viewerArg = Me(CurrentViewer)
 
                     On Error Resume Next
 
-                    PushObject(dancfpar)
+                    PushObject(viewerArg)
                     CurrentViewer = 0
 
                 End If
@@ -674,28 +674,28 @@ DoErr:
 
         ' These keys live under HKEY_LOCAL_MACHINE. An error opening or creating them is not
         ' caught here, so only a SetValue failure comes back as the return code (0 on success).
-        Dim nadir1 As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Robot")
-        Dim nadir2 As RegistryKey = nadir1.CreateSubKey("Working")
+        Dim robotKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Robot")
+        Dim sectionKey As RegistryKey = robotKey.CreateSubKey("Working")
 
         On Error Resume Next
-        nadir2.SetValue(keyer, keydat)
+        sectionKey.SetValue(keyer, keydat)
         SetRkey = Err.Number
         On Error GoTo 0
-        nadir2.Close()
-        nadir1.Close()
+        sectionKey.Close()
+        robotKey.Close()
 
     End Function
 
     Public Function SetNkey(keysect As String, keyer As String, keydat As String) As Integer
 
-        Dim nadir1 As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Robot")
-        Dim nadir2 As RegistryKey = nadir1.CreateSubKey(keysect)
+        Dim robotKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Robot")
+        Dim sectionKey As RegistryKey = robotKey.CreateSubKey(keysect)
         On Error Resume Next
-        nadir2.SetValue(keyer, keydat)
+        sectionKey.SetValue(keyer, keydat)
         SetNkey = Err.Number
         On Error GoTo 0
-        nadir2.Close()
-        nadir1.Close()
+        sectionKey.Close()
+        robotKey.Close()
 
     End Function
 
@@ -705,14 +705,14 @@ DoErr:
 
         ' CreateSubKey also creates the key when only reading. A missing value yields Nothing
         ' rather than "".
-        Dim nadir1 As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Robot")
-        Dim nadir2 As RegistryKey = nadir1.CreateSubKey("Working")
+        Dim robotKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Robot")
+        Dim sectionKey As RegistryKey = robotKey.CreateSubKey("Working")
 
         On Error Resume Next
-        GetRkey = nadir2.GetValue(keyer)
+        GetRkey = sectionKey.GetValue(keyer)
         On Error GoTo 0
-        nadir2.Close()
-        nadir1.Close()
+        sectionKey.Close()
+        robotKey.Close()
 
     End Function
 
@@ -720,13 +720,13 @@ DoErr:
 
         GetNkey = ""
 
-        Dim nadir1 As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Robot")
-        Dim nadir2 As RegistryKey = nadir1.CreateSubKey(keysect)
+        Dim robotKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Robot")
+        Dim sectionKey As RegistryKey = robotKey.CreateSubKey(keysect)
         On Error Resume Next
-        GetNkey = nadir2.GetValue(keyer)
+        GetNkey = sectionKey.GetValue(keyer)
         On Error GoTo 0
-        nadir2.Close()
-        nadir1.Close()
+        sectionKey.Close()
+        robotKey.Close()
 
     End Function
 

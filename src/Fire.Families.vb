@@ -265,13 +265,13 @@ L9:     If Erring(Err.Number, Err.Source & "/Time Support/" & verbsuf, Err.Descr
                 newstate = PopLogic()
                 VB6.SendKeys(PopObject(), newstate)
             Case "Shell"
-                pong2 = PopLong()
+                shellTimeout = PopLong()
                 logic1 = PopLogic()
                 ' Pops timeout, wait flag and window style before the command, so the script
                 ' pushes the command first.
-                pong1 = PopLong()
+                shellStyle = PopLong()
                 string1 = PopObject()
-                PushObject(Shell(string1, pong1, logic1, pong2))
+                PushObject(Shell(string1, shellStyle, logic1, shellTimeout))
             Case "Exit"
                 InterpretCycle = False
                 Me.lblRunning.Visible = False
@@ -295,8 +295,8 @@ L9:     If Erring(Err.Number, Err.Source & "/Sysx Support/" & verber, Err.Descri
     End Function
     Public Function SupReg(ByVal verbsuf As String) As Boolean
         Dim S As String
-        Dim Degain As String
-        Dim Moatbase As String
+        Dim subKeyName As String
+        Dim basePath As String
         Dim SoftBin As Microsoft.Win32.RegistryKey
         Dim SoftKey As Microsoft.Win32.RegistryKey
 
@@ -308,12 +308,12 @@ L9:     If Erring(Err.Number, Err.Source & "/Sysx Support/" & verber, Err.Descri
                 ' Pops the value name first, then the subkey, then the base path, so the script
                 ' pushes them in reverse.
                 S = PopObject() 'RKey registry key
-                Degain = PopObject() 'RType registry type
-                Moatbase = PopObject() 'RLong registry sub key
+                subKeyName = PopObject() 'RType registry type
+                basePath = PopObject() 'RLong registry sub key
                 ' CreateSubKey opens the key or creates it if absent, so even a read needs write
                 ' access under HKEY_LOCAL_MACHINE; a denied create goes to the error handler.
-                SoftBin = Registry.LocalMachine.CreateSubKey(Moatbase)
-                SoftKey = SoftBin.CreateSubKey(Degain)
+                SoftBin = Registry.LocalMachine.CreateSubKey(basePath)
+                SoftKey = SoftBin.CreateSubKey(subKeyName)
                 ' A failed read leaves string1 at its empty default instead of raising.
                 On Error Resume Next
                 string1 = SoftKey.GetValue(S)

@@ -73,8 +73,8 @@ Partial Public Class Fire
                         substr = NextValue() 'Anchor on the variable value, not the name
                         If XitFlag Then
                         Else
-                            yonval = PureInteger("&" & substr)
-                            PushObject(yonval)
+                            hexValue = PureInteger("&" & substr)
+                            PushObject(hexValue)
                         End If
                         Position = EndPos
                     Case 39 ''

@@ -117,15 +117,15 @@ ZipFault:
         Dim Found As Boolean = False
 
         ' The family's hub form gets the first chance. A "^" verb runs as a stored action instead.
-        Dim GtHub As Object = MepFormed(MepDist.Mep)
-        If IsNothing(GtHub) Then
+        Dim hubForm As Object = MepFormed(MepDist.Mep)
+        If IsNothing(hubForm) Then
         Else
             MepDist.MepMode = verbroot
             If MepStyle(verbsuf) Then
                 MepBaseAct(MepDist.Mep & "|" & MepDist.MepVerb)
                 Found = True
             Else
-                Found = GtHub.Hub(MepDist.MepMode, MepDist.MepVerb, "")
+                Found = hubForm.Hub(MepDist.MepMode, MepDist.MepVerb, "")
             End If
         End If
 
@@ -133,8 +133,8 @@ ZipFault:
         ' viewer's Hub.
         If Found Or (CurrentViewer = 0) Then
         Else
-            GtHub = FormOf(CurrentViewer)
-            Found = GtHub.Hub(verbroot, verbsuf, "")
+            hubForm = FormOf(CurrentViewer)
+            Found = hubForm.Hub(verbroot, verbsuf, "")
         End If
 
         Return Found
@@ -333,11 +333,11 @@ ZipFault:
             MepExecute()
             Found = True
         Else
-            Dim GtHub As Object = MepFormed(MepDist.MepFamily)
+            Dim hubForm As Object = MepFormed(MepDist.MepFamily)
 
-            If IsNothing(GtHub) Then
+            If IsNothing(hubForm) Then
             Else
-                Found = GtHub.Hub(MepDist.MepMode, MepDist.MepVerb, MepDist.MepContent)
+                Found = hubForm.Hub(MepDist.MepMode, MepDist.MepVerb, MepDist.MepContent)
             End If
         End If
 

@@ -181,7 +181,7 @@ Partial Public Class Fire
 		Dim chars As Long
 		Dim tokser As Long
 		Dim nexidx As Long
-		Dim figout As String
+		Dim remainder As String
 		Dim noneed As Boolean
 		Dim Current As Long
 		Current = 0
@@ -191,20 +191,20 @@ Partial Public Class Fire
 		tidx = poolha.Item(polsrch)
 		If IsNothing(tidx) Then
 			If (0) Then '-- new bone lines
-				figout = polsrch
+				remainder = polsrch
 				If pooltr.ListCount > 1 Then
 					noneed = False
 					Do
 						If pooltr.HasSubItems(CInt(Current)) Then
 							vkey = pooltr.Node(CInt(Current)).Children
 							Current = vkey.Item(vkey.Count - 1).EnumIndex
-Klapper: 
+TrySibling: 
 							tbidx = pooltr.Node(CInt(Current)).Values.Item("__Tree").Value
-							Select Case StrComp(tbidx, figout, CompareMethod.Text)
+							Select Case StrComp(tbidx, remainder, CompareMethod.Text)
 								Case -1
 									chars = Len(tbidx)
-									If VB.Left(figout, chars) = tbidx Then
-										figout = VB.Right(figout, Len(figout) - Len(tbidx))
+									If VB.Left(remainder, chars) = tbidx Then
+										remainder = VB.Right(remainder, Len(remainder) - Len(tbidx))
 									Else
 										noneed = True
 									End If
@@ -213,15 +213,15 @@ Klapper:
 									noneed = True
 								Case 1
 									chars = Len(tbidx)
-									If VB.Left(figout, chars) = tbidx Then
-										figout = VB.Right(figout, Len(figout) - Len(tbidx))
+									If VB.Left(remainder, chars) = tbidx Then
+										remainder = VB.Right(remainder, Len(remainder) - Len(tbidx))
 									Else
 										nexidx = pooltr.ItemPrevSibling(CInt(Current))
 										If nexidx < 0 Then
 											noneed = True
 										Else
 											Current = nexidx
-											GoTo Klapper
+											GoTo TrySibling
 										End If
 									End If
 							End Select

@@ -72,13 +72,12 @@
     Private LastVal As Long
     Private LastMeth As Long
     Private double1 As Double
-    Private pong1 As Long
-    Private pong2 As Long
-    Private pong3 As Long
+    Private shellStyle As Long
+    Private shellTimeout As Long
     Private token As String
     Private substr As String
     Private toksplit As Long
-    Private yonval As Integer
+    Private hexValue As Integer
     Private verbsuf As String
     Private verbroot As String
     Private LocalValve As Boolean
@@ -104,7 +103,7 @@
     Private oShellLink As Object
     Private dirnx As String
     Private TickCtr As Long
-    Private dancfpar As String
+    Private viewerArg As String
     Private logic1 As Boolean
     Private logic2 As Boolean
     Private long1 As Integer

@@ -42,23 +42,23 @@ Partial Public Class Photon
                 PhoFaulting = BasisB.PopLogic()
             Case "GetBackgroundInfo"
                 ' Pushes the descriptor of the background of the document at the popped index.
-                hwnd1 = BasisB.PopLong()
-                BasisB.PushObject(GetBackgroundInfo(hwnd1))
+                num1 = BasisB.PopLong()
+                BasisB.PushObject(GetBackgroundInfo(num1))
             Case "GetErrorStringFromDescriptor"
                 PSError = GetErrorStringFromDescriptor(BasisB.PopObject())
                 BasisB.PushObject(PSError)
             Case "HashToString"
-                hwnd1 = BasisB.PopLong()
-                BasisB.PushObject(HashToString(hwnd1))
+                num1 = BasisB.PopLong()
+                BasisB.PushObject(HashToString(num1))
             Case "LongToDict"
                 ' The key type (such as "phKey") is pushed after the number.
                 phostr1 = BasisB.PopObject()
-                hwnd1 = BasisB.PopLong()
-                BasisB.PushObject(LongToDict(hwnd1, phostr1))
+                num1 = BasisB.PopLong()
+                BasisB.PushObject(LongToDict(num1, phostr1))
             Case "LongToStr"
                 phostr1 = BasisB.PopObject()
-                hwnd1 = BasisB.PopLong()
-                BasisB.PushObject(LongToStr(hwnd1, phostr1))
+                num1 = BasisB.PopLong()
+                BasisB.PushObject(LongToStr(num1, phostr1))
             Case "Open"
                 ' Starts Photoshop and opens the dictionary through the data engine.
                 PSApp = CreateObject("Photoshop.Application")

@@ -47,10 +47,10 @@ Partial Public Class Photon
 
     Dim PhoError As String
     Dim texulter As String
-    Dim hwnd1 As Long
-    Dim hwnd2 As Long
-    Dim hwnd3 As Long
-    Dim hwnd4 As Long
+    Dim num1 As Long
+    Dim num2 As Long
+    Dim num3 As Long
+    Dim num4 As Long
     Dim factdouble As Double
     Dim ColorMod As Object
     Dim PhoFound As Long
@@ -63,7 +63,7 @@ Partial Public Class Photon
     Dim FontObj As TextFont
     Dim anchorx As Double
     Dim anchory As Double
-    Dim hwnd5, hwnd6, hwnd7, hwnd8 As Long
+    Dim num5, num6, num7, num8 As Long
     Dim texter As String
     Dim colred As Double
     Dim mustdesc As ActionDescriptor

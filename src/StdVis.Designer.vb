@@ -215,14 +215,14 @@ Partial Class StdVis
   Private ProgPercent As Integer
   Private ZoomX As Integer
   Private ZoomY As Integer
-  Private hwnd1 As Integer
-  Private hwnd2 As Integer
-  Private hwnd3 As Integer
-  Private hwnd4 As Integer
-  Private hwnd5 As Integer
-  Private hwnd6 As Integer
-  Private hwnd7 As Integer
-  Private hwnd8 As Integer
+  Private num1 As Integer
+  Private num2 As Integer
+  Private num3 As Integer
+  Private num4 As Integer
+  Private num5 As Integer
+  Private num6 As Integer
+  Private num7 As Integer
+  Private num8 As Integer
   Private VuFaulting As Boolean
   Private VuError As String
   Private resulter As String

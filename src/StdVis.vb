@@ -257,17 +257,17 @@ Oops:
 				VuFaulting = PopLogic
 				
 			Case "HsvRgb"
-				hwnd3 = PopInt
-				hwnd2 = PopInt
-				hwnd1 = PopInt
-				Dim rgbed As Integer = System.Drawing.ColorTranslator.ToOle(VU.RGBfromHSV(CShort(hwnd1), CShort(hwnd2), CShort(hwnd3)))
+				num3 = PopInt
+				num2 = PopInt
+				num1 = PopInt
+				Dim rgbed As Integer = System.Drawing.ColorTranslator.ToOle(VU.RGBfromHSV(CShort(num1), CShort(num2), CShort(num3)))
 				PushObject(rgbed.ToString)
 				
 			Case "RgbHsv"
-				hwnd1 = PopInt
-				PushStr(VU.HSV_HfromRGB(hwnd1))
-				PushStr(VU.HSV_SfromRGB(hwnd1))
-				PushStr(VU.HSV_VfromRGB(hwnd1))
+				num1 = PopInt
+				PushStr(VU.HSV_HfromRGB(num1))
+				PushStr(VU.HSV_SfromRGB(num1))
+				PushStr(VU.HSV_VfromRGB(num1))
 				
 			' Reading the region resets its bounds to zero for the next sweep.
 			Case "MouseRgn"
@@ -307,51 +307,51 @@ Oops:
 	End Function
 	Private Sub VirRaiseEvent(ByRef imasker As Integer, ByRef idater As Integer, ByVal imasked As Integer, ByVal evtype As String, ByVal tagger As String, ByVal claimer As Byte, Optional ByVal Button As Object = Nothing, Optional ByVal Shift As Object = Nothing, Optional ByVal X As Single = 0, Optional ByVal Y As Single = 0)
 		
-		Dim mevvr As MouReport
-		Dim yokey As System.Drawing.Point
+		Dim mouseReport As MouReport
+		Dim cursorPos As System.Drawing.Point
 		
-		GetCursorPos(yokey)
+		GetCursorPos(cursorPos)
 		
 		'determine mouse data
 		
 		If IsNothing(Button) Then
-			mevvr.MouBut = LastLoc.MouBut
-			mevvr.MouSel = LastLoc.MouSel
+			mouseReport.MouBut = LastLoc.MouBut
+			mouseReport.MouSel = LastLoc.MouSel
 		Else
 			' The low 16 bits are the button and the rest the selection: 131073 gives MouBut 1 and
 			' MouSel 2.
-			mevvr.MouBut = Button And 65535
-			mevvr.MouSel = Fix(Button / 65536)
+			mouseReport.MouBut = Button And 65535
+			mouseReport.MouSel = Fix(Button / 65536)
 		End If
 		If IsNothing(Shift) Then
-			mevvr.MouShift = LastLoc.MouShift
+			mouseReport.MouShift = LastLoc.MouShift
 		Else
-			mevvr.MouShift = Shift
+			mouseReport.MouShift = Shift
 		End If
 		' The position is where the cursor is now, in this form's client coordinates, even for
 		' events from VU or VUALT.
-		ScreenToClient(Handle.ToInt32, yokey)
-		mevvr.MouX = yokey.X
-		mevvr.MouY = yokey.Y
+		ScreenToClient(Handle.ToInt32, cursorPos)
+		mouseReport.MouX = cursorPos.X
+		mouseReport.MouY = cursorPos.Y
 		
-		mevvr.MouOwner = evtype
-		mevvr.MouTag = tagger
+		mouseReport.MouOwner = evtype
+		mouseReport.MouTag = tagger
 		
 		' Only events whose bit is set in the mask update LastLoc and reach the dispatcher, so
 		' MouseWas and MouseDid report the last unmasked event.
 		If Not ((imasker And imasked) = 0) Then
 			
-			LastLoc.MouBut = mevvr.MouBut
-			LastLoc.MouOwner = mevvr.MouOwner
-			LastLoc.MouSel = mevvr.MouSel
-			LastLoc.MouShift = mevvr.MouShift
-			LastLoc.MouTag = mevvr.MouTag
-			LastLoc.MouX = mevvr.MouX
-			LastLoc.MouY = mevvr.MouY
+			LastLoc.MouBut = mouseReport.MouBut
+			LastLoc.MouOwner = mouseReport.MouOwner
+			LastLoc.MouSel = mouseReport.MouSel
+			LastLoc.MouShift = mouseReport.MouShift
+			LastLoc.MouTag = mouseReport.MouTag
+			LastLoc.MouX = mouseReport.MouX
+			LastLoc.MouY = mouseReport.MouY
 			
 			'trigger events
 			
-			Dim raiser As String = mevvr.MouBut & " '" & mevvr.MouOwner & "' " & mevvr.MouSel & " " & mevvr.MouShift & " '" & mevvr.MouTag & "' " & mevvr.MouX & " " & mevvr.MouY & " '" & Tag & "' viewing"
+			Dim raiser As String = mouseReport.MouBut & " '" & mouseReport.MouOwner & "' " & mouseReport.MouSel & " " & mouseReport.MouShift & " '" & mouseReport.MouTag & "' " & mouseReport.MouX & " " & mouseReport.MouY & " '" & Tag & "' viewing"
 			' The message lists button, owner, selection, shift, tag, x, y and the form Tag, with
 			' text fields in single quotes, and ends with "viewing".
 			Requesting(LastLoc.MouTag, LastLoc.MouOwner, raiser)
