@@ -520,9 +520,7 @@ DoErr:
         long2 = PopLong()
         long1 = PopLong()
 
-        Dim sample = FormOf(subf)
-
-        sample.SetBounds(long1, long2, long3, long4)
+        FormOf(subf).SetBounds(long1, long2, long3, long4)
 
     End Sub
 
@@ -587,14 +585,13 @@ DoErr:
 
         Dim corestr As String = ""
 
-        Dim lbusy As String
+        Dim evArgs As String
         Dim causer As String
-        ' Each queued event is three entries: core3, causer and lbusy, popped in that order with
+        ' Each queued event is three entries: formId, causer and evArgs, popped in that order with
         ' the whole stack rolled before each pop. The Count > 0 test assumes entries are always
         ' stored as full triplets.
         Dim famer As Long
-        Dim core3 As Integer
-        Dim mepcurr As String
+        Dim formId As Integer
 
         ' While a script is interpreting or frozen, no queued event is taken, so Run is never
         ' re-entered from this pump.
@@ -618,13 +615,13 @@ DoErr:
                 MepDist.Lockd.VaClaimer()
 
                 MepDist.MepStack.Roll(-1, MepDist.MepStack.Count)
-                core3 = MepDist.MepStack.Pop()
+                formId = MepDist.MepStack.Pop()
 
                 MepDist.MepStack.Roll(-1, MepDist.MepStack.Count)
                 causer = MepDist.MepStack.Pop()
 
                 MepDist.MepStack.Roll(-1, MepDist.MepStack.Count)
-                lbusy = MepDist.MepStack.Pop()
+                evArgs = MepDist.MepStack.Pop()
 
                 MepDist.Lockd.VaUnclaimer()
 
@@ -634,9 +631,7 @@ DoErr:
 
                     TickCtr += 1
 
-                    mepcurr = MepActs(famer)
-
-                    If Run(core3 & " !App.EvMep " & lbusy & mepcurr) Then
+                    If Run(formId & " !App.EvMep " & evArgs & MepActs(famer)) Then
 
                     Else
 

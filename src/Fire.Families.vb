@@ -54,7 +54,7 @@ Partial Public Class Fire
                 ' The text must be decoded before it can be executed.
                 MepDecode(PopObject()) : MepExecute()
             Case "Start"
-                name2 = PopObject() : Inject(MepF(name2))
+                Inject(MepF(PopObject()))
             Case "Halt"
                 MepStack.Clear()
             Case "Seen"
@@ -71,7 +71,6 @@ L9:     If Erring(Err.Number, Err.Source & "/MEP Support/" & verbsuf, Err.Descri
         Dim DimForm As Form
         Dim BackForm As Form
         Dim AimForm As Form
-        Dim string6 As String
         SupApp = True 'Until Proven False
         On Error GoTo L9
         Select Case verbsuf
@@ -103,7 +102,7 @@ L9:     If Erring(Err.Number, Err.Source & "/MEP Support/" & verbsuf, Err.Descri
             ' End terminates the whole process at once.
             Case "End" : End
             Case "Event"
-                string6 = PopObject() : MepDecode(string6) : MepExecute()
+                MepDecode(PopObject()) : MepExecute()
             Case "Float" 'f Form
                 long1 = PopLong() : long2 = PopLong()
                 AimForm = FormOf(long2)

@@ -73,8 +73,7 @@ Partial Public Class Fire
                         substr = NextValue() 'Anchor on the variable value, not the name
                         If XitFlag Then
                         Else
-                            hexValue = PureInteger("&" & substr)
-                            PushObject(hexValue)
+                            PushObject(PureInteger("&" & substr))
                         End If
                         Position = EndPos
                     Case 39 ''
@@ -456,9 +455,9 @@ Partial Public Class Fire
                         If XitFlag Then
                         Else
                             Dim Found As Boolean = False
-                            Dim methCount As Integer = GetMethod(substr) 'Do execute methods or chain to distrib
-                            If methCount > 0 Then
-                                Select Case MethodType(methCount)
+                            Dim methIndex As Integer = GetMethod(substr) 'Do execute methods or chain to distrib
+                            If methIndex > 0 Then
+                                Select Case MethodType(methIndex)
                                     ' The "Mep" and "Base" types leave Found False, so the name
                                     ' still goes through the lookups below.
                                     Case "Mep"
@@ -467,7 +466,7 @@ Partial Public Class Fire
                                         PushCurrent()
                                         ' The method text replaces Verb and runs from its first
                                         ' character; PushCurrent is called before the switch.
-                                        Verb = MethodText(methCount)
+                                        Verb = MethodText(methIndex)
                                         Position = 1
                                         Found = True
                                     Case Else

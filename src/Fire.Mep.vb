@@ -22,7 +22,7 @@ Partial Public Class Fire
     ''' it.
     ''' </summary>
     Private Function ActZip(ByRef verbsuf As String) As Boolean
-        Dim NotZipVerb As Boolean = True
+        Dim IsZipVerb As Boolean = True
 
         zipresult = 0
         Err.Clear()
@@ -90,7 +90,7 @@ Partial Public Class Fire
 
             Case Else
                 ' False tells the caller this is not a zip verb, so it can be tried elsewhere.
-                NotZipVerb = False
+                IsZipVerb = False
         End Select
 
         ' LastZip is read by "Result" before this line runs, so "Result" reports the previous
@@ -98,7 +98,7 @@ Partial Public Class Fire
         ' Result pushes 5.
         LastZip = zipresult
         On Error GoTo 0
-        Return NotZipVerb
+        Return IsZipVerb
 
 ' Records number, description and source, then Resume Next continues at the statement after the
 ' one that failed.
@@ -106,7 +106,7 @@ ZipFault:
         ZipError = VB6.Format(Err.Number) & ", " & Err.Description & " <" & Err.Source & "> ..."
         zipresult = Err.Number
         Resume Next
-        Return NotZipVerb
+        Return IsZipVerb
     End Function
 
 #End Region
@@ -183,16 +183,16 @@ ZipFault:
 
     Public Function NumOf(ByVal formck As String) As Long
         Dim indxer As Integer = 0
-        Dim Master As String
+        Dim numberText As String
 
         ' Looking up a missing family creates its node, so this query is not read-only. A new node
         ' has no numeric _Number and yields 0.
         indxer = MepFamTr(formck)
 
         If indxer > 0 Then
-            Master = CStr(mepPool.Node(indxer).Values.Item("_Number").Value)
-            If IsNumeric(Master) Then
-                Return CLng(Master)
+            numberText = CStr(mepPool.Node(indxer).Values.Item("_Number").Value)
+            If IsNumeric(numberText) Then
+                Return CLng(numberText)
             End If
         Else
             Return 0
@@ -200,11 +200,9 @@ ZipFault:
     End Function
 
     Public Function [NameOf](ByVal formck As Long) As String
-        Dim mepout As String
         Dim n As Integer = PoolM(formck)
         If n > 0 Then
-            mepout = CStr(mepPool.Node(n).Values.Item("_Fname").Value)
-            Return mepout
+            Return CStr(mepPool.Node(n).Values.Item("_Fname").Value)
         Else
             Return ""
         End If
@@ -258,7 +256,7 @@ ZipFault:
     End Sub
 
     Public Sub Inject(ByVal opener As Form)
-        Dim dpname As Integer
+        Dim famNode As Integer
         Dim m As Object
 
         m = opener
@@ -266,11 +264,11 @@ ZipFault:
         ' Keyed "Frm" & MepForm so FormOf, MepFormed and MepClose can find it by number.
         MepDist.MepFrms.Add(Key:="Frm" & MepDist.MepForm, Item:=opener)
 
-        dpname = MepFamTr(MepDist.Mep)
-        mepPool.Node(dpname).Values.Item("_Fname").Value = MepDist.Mep
+        famNode = MepFamTr(MepDist.Mep)
+        mepPool.Node(famNode).Values.Item("_Fname").Value = MepDist.Mep
         ' _Number links the family node to the form key, and NumOf reads it back.
-        mepPool.Node(dpname).Values.Item("_Number").Value = CStr(MepDist.MepForm)
-        mepPool.Node(dpname).Values.Item("_Form").Value = opener.Name
+        mepPool.Node(famNode).Values.Item("_Number").Value = CStr(MepDist.MepForm)
+        mepPool.Node(famNode).Values.Item("_Form").Value = opener.Name
 
         ' Late bound, so the opener must expose MepStr and MepId.
         m.MepStr = MepDist.Mep
@@ -281,7 +279,6 @@ ZipFault:
         Dim Bef As Integer
         Dim Aft As Integer
 
-        Dim mfam As String = ""
         Dim MepIsntMep As Boolean = False
 
         ' Parses "family|verb|content". For example, "Files|Open|a.txt" gives family Files, verb
@@ -394,15 +391,13 @@ ZipFault:
 
     Public Function MepExecute() As Boolean
         Dim meth As Long
-        Dim metx As String
 
         meth = GetMep(MepDist.MepFamily & "|" & MepDist.MepVerb)
 
         ' The content is placed before the stored context, so content "x" with context "Go" runs
         ' "x Go".
         If meth > 0 Then
-            metx = MepActs(meth)
-            Running(MepDist.MepContent & " " & metx)
+            Running(MepDist.MepContent & " " & MepActs(meth))
             Return True
         Else
             Return False

@@ -70,19 +70,17 @@ Partial Public Class Fire
 	End Function
 	Public Function ChangePriority(ByRef dwPriorityClass As Integer) As Boolean
 		Dim ProcessHandle As Integer
-		Dim theProcessID As Integer
-		theProcessID = GetCurrentProcessId()
-		ProcessHandle = OpenProcess(&H200, -1, theProcessID)
+		ProcessHandle = OpenProcess(&H200, -1, GetCurrentProcessId())
 		
 		' If the process cannot be opened, the result stays at its default of False.
 		If ProcessHandle = 0 Then
 			
 		Else
-			Dim cpyHandle As Integer
-			cpyHandle = SetPriorityClass(ProcessHandle, dwPriorityClass)
+			Dim setResult As Integer
+			setResult = SetPriorityClass(ProcessHandle, dwPriorityClass)
 			CloseHandle(ProcessHandle)
 			
-			ChangePriority = cpyHandle <> 0 '-- True if priority changed
+			ChangePriority = setResult <> 0 '-- True if priority changed
 		End If
 	End Function
 	Public Sub SetValue(ByVal setter As String, ByVal dataval As String)
@@ -288,32 +286,32 @@ TrySibling:
 		Do
 			' This finds the last backslash. "C:\dir\a.txt" gives "C:\dir\", and no backslash
 			' gives "".
-			long6 = InStr(CInt(long5 + 1), String8, "\")
+			long6 = InStr(long5 + 1, String8, "\")
 			If long6 = 0 Then Exit Do
 			long5 = long6
 		Loop 
-		If long5 > 0 Then String9 = VB.Left(String8, CInt(long5))
+		If long5 > 0 Then String9 = VB.Left(String8, long5)
 	End Sub
 	Private Sub SplitDestPrefix()
 		String3 = ""
 		long5 = 0
 		Do 
-			long6 = InStr(CInt(long5 + 1), String0, "\")
+			long6 = InStr(long5 + 1, String0, "\")
 			If long6 = 0 Then Exit Do
 			long5 = long6
 		Loop 
-		If long5 > 0 Then String3 = VB.Left(CStr(String0), CInt(long5))
+		If long5 > 0 Then String3 = VB.Left(CStr(String0), long5)
 		' The folder part and this name part together always rebuild String0.
 		String4 = VB.Right(CStr(String0), Len(String0) - Len(String3))
 	End Sub
 	Private Function DeriveTarget() As String
-		Dim asterprefix As String
-		Dim punktpostfix As String
+		Dim sourceChar As String
+		Dim patternChar As String
 		long3 = 1
 		DeriveTarget = ""
 		For long1 = 1 To Len(String4)
-			punktpostfix = Mid(String4, long1, 1)
-			Select Case punktpostfix
+			patternChar = Mid(String4, long1, 1)
+			Select Case patternChar
 				Case "?"
 					' Each "?" copies one source character; past the end of dirnx Mid returns ""
 					' and nothing is added. With String4 "*.bak" and dirnx "data.txt" the result
@@ -322,13 +320,13 @@ TrySibling:
 					long3 = long3 + 1
 				Case "*"
 					For long4 = 1 To Len(dirnx) - long3 + 1
-						asterprefix = Mid(dirnx, long3, 1)
-						If asterprefix = "." Then Exit For
-						DeriveTarget = DeriveTarget & asterprefix
+						sourceChar = Mid(dirnx, long3, 1)
+						If sourceChar = "." Then Exit For
+						DeriveTarget = DeriveTarget & sourceChar
 						long3 = long3 + 1
 					Next long4
 				Case Else
-					DeriveTarget = DeriveTarget & punktpostfix
+					DeriveTarget = DeriveTarget & patternChar
 					' Literal characters also advance long3, which keeps the source position in
 					' step with the pattern.
 					long3 = long3 + 1

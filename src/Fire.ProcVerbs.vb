@@ -78,9 +78,7 @@ Partial Public Class Fire
     ''' Always cancels, so the list cannot be renamed by the user.
     ''' </summary>
     Private Sub listSeekX_BeforeLabelEdit(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.LabelEditEventArgs) Handles listSeekX.BeforeLabelEdit
-        Dim Cancel As Boolean = eventArgs.CancelEdit
-        Cancel = True
-        eventArgs.CancelEdit = Cancel
+        eventArgs.CancelEdit = True
     End Sub
 
     Private Sub listSeekX_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles listSeekX.Click
@@ -99,9 +97,7 @@ Partial Public Class Fire
     ''' Always cancels, so the stack list stays read-only.
     ''' </summary>
     Private Sub listStackX_BeforeLabelEdit(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.LabelEditEventArgs) Handles listStackX.BeforeLabelEdit
-        Dim Cancel As Boolean = eventArgs.CancelEdit
-        Cancel = True
-        eventArgs.CancelEdit = Cancel
+        eventArgs.CancelEdit = True
     End Sub
 
 
@@ -507,7 +503,6 @@ problem:
         Dim list1(0 To 0) As String
         list1(0) = ""
         Dim list2() As String = list1
-        Dim long2 As Long = 0
         Dim strlister As String = ""
         ' Everything up to the last "\" is the directory and the rest is the file mask. With no
         ' "\", the current directory is used.

@@ -77,7 +77,6 @@
     Private token As String
     Private substr As String
     Private toksplit As Long
-    Private hexValue As Integer
     Private verbsuf As String
     Private verbroot As String
     Private LocalValve As Boolean

@@ -31,8 +31,6 @@ Module MepDist
     ' * Pushes the form id, the event string and the additional arguments
     ' * onto the Mep stack...
     Public Function EvInto(ByVal frmer As Integer, ByVal evrun As String, ByVal evadd As String) As Boolean
-        Dim result As Boolean
-
         ' EvInsure is a busy flag. A caller that arrives here while another push is in progress,
         ' re-entered through DoEvents, pumps messages until the flag clears, so the three pushes
         ' of one event never interleave.
@@ -47,9 +45,8 @@ Module MepDist
         MepStack.Push(evrun)
         MepStack.Push(evadd)
         Lockd.VbUnclaimer()
-        result = True
         EvInsure = False
-        EvInto = result
+        EvInto = True
     End Function
 
     ' * Function: MepWithEvents()
