@@ -107,23 +107,15 @@ Partial Public Class Photon
     ' Photoshop Conversions between long, string, types etc
     '-------------------------------------------------------------------------------
     Function GetRegioner() As Object ' collects coords for 1-2-3 reference coord 4 selections
-        Dim regiony2(4) As Double
-        Dim tregionx1 As Double
-        Dim tregionx2 As Double
-        Dim tregionx3 As Double
-        Dim tregiony4 As Double
+        Dim region(4) As Double
         ' The stack is last in, first out, so the coordinates are popped in the reverse of their
         ' push order: left, top, right, bottom.
-        tregiony4 = BasisB.PopObject() ' bottom coord
-        tregionx3 = BasisB.PopObject() ' right coord
-        tregionx2 = BasisB.PopObject() ' top coord
-        tregionx1 = BasisB.PopObject() ' left coord
-        regiony2(0) = tregionx1
-        regiony2(1) = tregionx2
-        regiony2(2) = tregionx3
-        regiony2(3) = tregiony4
+        region(3) = BasisB.PopObject() ' bottom coord
+        region(2) = BasisB.PopObject() ' right coord
+        region(1) = BasisB.PopObject() ' top coord
+        region(0) = BasisB.PopObject() ' left coord
         ' The array is declared (4), so it has five elements, and element 4 is left at 0.
-        GetRegioner = regiony2
+        GetRegioner = region
     End Function
     Function HashToString(ByVal hash As Long) As String
         ' Convert a 4 byte hash back into a string type id.
@@ -246,7 +238,7 @@ Partial Public Class Photon
         Dim CurrentRecordset As Recordset = phors.Clone
         On Error Resume Next
         Dim curpos As Long
-        Dim returnType As Long
+        Dim charCode As Long
         LongToDict = ""
         If Len(keyType) > 0 Then
             CurrentRecordset.Index = "Numeric"
@@ -263,8 +255,8 @@ Partial Public Class Photon
             ' The scan starts at the fourth character to skip the type prefix and returns the text
             ' from the first capital letter on. For example, "phKeySelection" gives "Selection".
             For curpos = 4 To Len(CurrentRecordset.Fields("StrStr").Value)
-                returnType = Asc(Mid(CType(CurrentRecordset.Fields("StrStr").Value, String), curpos, 1))
-                If (returnType >= 65 And returnType <= 90) Then ' we have a capital letter
+                charCode = Asc(Mid(CType(CurrentRecordset.Fields("StrStr").Value, String), curpos, 1))
+                If (charCode >= 65 And charCode <= 90) Then ' we have a capital letter
                     LongToDict = Mid(CurrentRecordset.Fields("StrStr").Value, curpos)
                     Exit For
                 End If
@@ -289,13 +281,11 @@ Partial Public Class Photon
         ' a simple string form (such as 'Hz  ')
         On Error Resume Next
         Dim SmallTF As Boolean = False
-        Dim Smallflag As String
         LongToStr = ""
         ' Numbers below the smallest four-byte hash are runtime IDs, so Photoshop converts them
         ' instead of the dictionary.
         If inputLong < SMALLESTHASHVALUE Then
-            Smallflag = PSApp.TypeIDToStringID(inputLong)
-            LongToStr = Smallflag
+            LongToStr = PSApp.TypeIDToStringID(inputLong)
             SmallTF = True
         End If
         If SmallTF = False Then
@@ -321,7 +311,6 @@ Partial Public Class Photon
         Dim Testref As ActionReference
         Dim PropCounter As Long
         Dim keyIndex As Long
-        Dim keyName As String
         Testref = New ActionReference
         Testref.PutEnumerated(inputClass, 1332896878, 1416783732) ' 'Ordn', 'Trgt'
         ActD = PSApp.ExecuteActionGet(Testref)
@@ -334,8 +323,7 @@ Partial Public Class Photon
                 For keyIndex = 0 To PropCounter - 1
                     ' Keys are looked up with the "phKey" type so the dictionary returns key names
                     ' rather than class or enum names.
-                    keyName = Me.LongToStr(ActD.GetKey(keyIndex), "phKey")
-                    BasisB.PushObject(keyName)
+                    BasisB.PushObject(Me.LongToStr(ActD.GetKey(keyIndex), "phKey"))
                 Next keyIndex
             End If
         End If
@@ -381,11 +369,11 @@ Partial Public Class Photon
     End Function
     Public Function GetBackgroundInfo(ByVal docIndex As Long) As ActionDescriptor
         On Error Resume Next
-        Dim activeDoc As ActionReference
-        activeDoc = New ActionReference
-        activeDoc.PutProperty(1113811788, 1113811815) ' 'BckL', 'Bckg'
-        activeDoc.PutIndex(1147366766, docIndex) ' 'Dcmn'
-        GetBackgroundInfo = PSApp.ExecuteActionGet(activeDoc)
+        Dim backgroundRef As ActionReference
+        backgroundRef = New ActionReference
+        backgroundRef.PutProperty(1113811788, 1113811815) ' 'BckL', 'Bckg'
+        backgroundRef.PutIndex(1147366766, docIndex) ' 'Dcmn'
+        GetBackgroundInfo = PSApp.ExecuteActionGet(backgroundRef)
     End Function
     Public Function GetErrorStringFromDescriptor(ByVal desc As ActionDescriptor) As String
         ' checks to see if a 'Msge' property exists, then returns it

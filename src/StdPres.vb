@@ -691,9 +691,8 @@ Public Class StdPres
             ' EarlyDie after Input and Pattern have already been stored. Option Compare Text does
             ' not change regex matching, which stays case-sensitive unless the pattern says
             ' otherwise.
-            Dim rx As MatchCollection = Regex.Matches(nodetext, relates)
             Dim matchnode, capnode, groupnode, grpcapnode As Long
-            For Each act As Match In rx
+            For Each act As Match In Regex.Matches(nodetext, relates)
               ' The label is the index, right-aligned to three characters, followed by the length.
               ' Index 7 with length 4 gives "<  7 4>". Index 1234 keeps only "234", so the exact
               ' numbers live in the Index and Length values.

@@ -48,19 +48,16 @@ Partial Public Class StdVis
 		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_ZOOM, "Zoom", CStr(VUALT.Tag), 216, 0, 0, 0, 0)
 	End Sub
 	Private Sub VLST_ClickEvent(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles VLST.ClickEvent
-		' Click, double-click, mouse-down and mouse-move use literal bits &H40000, &H80000,
-		' &H100000 and &H200000. These sit between the named bits and must stay distinct from
-		' them.
-		VirRaiseEvent(ImaskVu, IdataVu, &H40000, "Click", CStr(VLST.Tag), 217, 0, 0, 0, 0)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_LCLICK, "Click", CStr(VLST.Tag), 217, 0, 0, 0, 0)
 	End Sub
 	Private Sub VLSTALT_ClickEvent(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles VLSTALT.ClickEvent
-		VirRaiseEvent(ImaskAlt, IdataAlt, &H40000, "Click", CStr(VLSTALT.Tag), 218, 0, 0, 0, 0)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_LCLICK, "Click", CStr(VLSTALT.Tag), 218, 0, 0, 0, 0)
 	End Sub
 	Private Sub VLST_DblClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles VLST.DblClick
-		VirRaiseEvent(ImaskVu, IdataVu, &H80000, "DblClick", CStr(VLST.Tag), 219, 0, 0, 0, 0)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_LDBLCLICK, "DblClick", CStr(VLST.Tag), 219, 0, 0, 0, 0)
 	End Sub
 	Private Sub VLSTALT_DblClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles VLSTALT.DblClick
-		VirRaiseEvent(ImaskAlt, IdataAlt, &H80000, "DblClick", CStr(VLSTALT.Tag), 220, 0, 0, 0, 0)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_LDBLCLICK, "DblClick", CStr(VLSTALT.Tag), 220, 0, 0, 0, 0)
 	End Sub
 	Private Sub VLST_ItemSelected(ByVal eventSender As Object, ByVal eventArgs As AxLEADImgListLib._LEADImgListEvents_ItemSelectedEvent) Handles VLST.ItemSelected
 		' The item index goes in the upper 16 bits and the low 16 bits stay zero, so index 3 is
@@ -77,16 +74,16 @@ Partial Public Class StdVis
 		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_LITEM, "Ignore", CStr(VLSTALT.Tag), 224, eventArgs.nIndex * &H10000, 0, 0, 0)
 	End Sub
 	Private Sub VLST_MouseDownEvent(ByVal eventSender As Object, ByVal eventArgs As AxLEADImgListLib._LEADImgListEvents_MouseDownEvent) Handles VLST.MouseDownEvent
-		VirRaiseEvent(ImaskVu, IdataVu, &H100000, "Down", CStr(VLST.Tag), 225, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_LMDOWN, "Down", CStr(VLST.Tag), 225, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VLSTALT_MouseDownEvent(ByVal eventSender As Object, ByVal eventArgs As AxLEADImgListLib._LEADImgListEvents_MouseDownEvent) Handles VLSTALT.MouseDownEvent
-		VirRaiseEvent(ImaskAlt, IdataAlt, &H100000, "Down", CStr(VLSTALT.Tag), 226, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_LMDOWN, "Down", CStr(VLSTALT.Tag), 226, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VLST_MouseMoveEvent(ByVal eventSender As Object, ByVal eventArgs As AxLEADImgListLib._LEADImgListEvents_MouseMoveEvent) Handles VLST.MouseMoveEvent
-		VirRaiseEvent(ImaskVu, IdataVu, &H200000, "Move", CStr(VLST.Tag), 227, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_LMMOVE, "Move", CStr(VLST.Tag), 227, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VLSTALT_MouseMoveEvent(ByVal eventSender As Object, ByVal eventArgs As AxLEADImgListLib._LEADImgListEvents_MouseMoveEvent) Handles VLSTALT.MouseMoveEvent
-		VirRaiseEvent(ImaskAlt, IdataAlt, &H200000, "Move", CStr(VLSTALT.Tag), 228, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_LMMOVE, "Move", CStr(VLSTALT.Tag), 228, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VLST_MouseUpEvent(ByVal eventSender As Object, ByVal eventArgs As AxLEADImgListLib._LEADImgListEvents_MouseUpEvent) Handles VLST.MouseUpEvent
 		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_LMUP, "Up", CStr(VLST.Tag), 229, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)

@@ -222,13 +222,13 @@ Oops:
 		End If
 	End Sub
 	''' <summary>
-	''' Same both-or-nothing claim, but taking B before A. timechan is narrowed to a Byte, so it
+	''' Same both-or-nothing claim, but taking B before A. claimer is narrowed to a Byte, so it
 	''' must be 0 to 255, and 0 is the value meaning unowned.
 	''' </summary>
-	Private Function ClaimVv(ByVal timechan As Integer) As Boolean
-		ClaimVvC(timechan)
-		ClaimVvD(timechan)
-		ClaimVv = ClaimVvCD(timechan)
+	Private Function ClaimVv(ByVal claimer As Integer) As Boolean
+		ClaimVvC(claimer)
+		ClaimVvD(claimer)
+		ClaimVv = ClaimVvCD(claimer)
 	End Function
 	Private Function ClaimVvCD(ByVal claimer As Byte) As Boolean
 		ClaimVvCD = ((QueOwnerB = claimer) And (QueOwnerA = claimer))
@@ -260,8 +260,7 @@ Oops:
 				num3 = PopInt
 				num2 = PopInt
 				num1 = PopInt
-				Dim rgbed As Integer = System.Drawing.ColorTranslator.ToOle(VU.RGBfromHSV(CShort(num1), CShort(num2), CShort(num3)))
-				PushObject(rgbed.ToString)
+				PushObject(System.Drawing.ColorTranslator.ToOle(VU.RGBfromHSV(CShort(num1), CShort(num2), CShort(num3))).ToString)
 				
 			Case "RgbHsv"
 				num1 = PopInt
@@ -391,12 +390,12 @@ Oops:
 		End If
 	End Sub
 	Private Sub SeeView_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Click
-		' Form clicks use mask bits 65536 and 131072, apart from the image control's 1 and 2, so
-		' each can be enabled on its own.
-		VirRaiseEvent(ImaskVu, IdataVu, 65536, "Click", CStr(Tag), 76)
+		' Form clicks have their own mask bits, apart from the image control's VUMASK_CLICK and
+		' VUMASK_DBLCLICK, so each can be enabled on its own.
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_UCLICK, "Click", CStr(Tag), 76)
 	End Sub
 	Private Sub SeeView_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.DoubleClick
-		VirRaiseEvent(ImaskVu, IdataVu, 131072, "DblClick", CStr(Tag), 77)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_UDBLCLICK, "DblClick", CStr(Tag), 77)
 	End Sub
 	
 	Private Sub SeeView_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
@@ -404,16 +403,12 @@ Oops:
 		' 1, 2 and 4; Shift, Control and Alt divided by &H10000 give 1, 2 and 4 the same way.
 		Dim Button As Short = eventArgs.Button \ &H100000
 		Dim Shift As Short = System.Windows.Forms.Control.ModifierKeys \ &H10000
-		Dim X As Single = eventArgs.X
-		Dim Y As Single = eventArgs.Y
-		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_UMDOWN, "Down", CStr(Tag), 71, Button, Shift, X, Y)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_UMDOWN, "Down", CStr(Tag), 71, Button, Shift, eventArgs.X, eventArgs.Y)
 	End Sub
 	Private Sub SeeView_MouseUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
 		Dim Button As Short = eventArgs.Button \ &H100000
 		Dim Shift As Short = System.Windows.Forms.Control.ModifierKeys \ &H10000
-		Dim X As Single = eventArgs.X
-		Dim Y As Single = eventArgs.Y
-		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_UMUP, "Up", CStr(Tag), 73, Button, Shift, X, Y)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_UMUP, "Up", CStr(Tag), 73, Button, Shift, eventArgs.X, eventArgs.Y)
 	End Sub
 	Private Sub VU_Animate(ByVal eventSender As System.Object, ByVal eventArgs As AxLEADLib._DLeadEvents_AnimateEvent) Handles VU.Animate
 		' These fields are shared by VU and VUALT, so the control that fired last sets them.
@@ -425,34 +420,34 @@ Oops:
 		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_ANIMATE, "Animate", CStr(VUALT.Tag), 102)
 	End Sub
 	Private Sub VU_ClickEvent(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles VU.ClickEvent
-		VirRaiseEvent(ImaskVu, IdataVu, 1, "Click", CStr(VU.Tag), 103)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_CLICK, "Click", CStr(VU.Tag), 103)
 	End Sub
 	Private Sub VUALT_ClickEvent(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles VUALT.ClickEvent
-		VirRaiseEvent(ImaskAlt, IdataAlt, 1, "Click", CStr(VUALT.Tag), 104)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_CLICK, "Click", CStr(VUALT.Tag), 104)
 	End Sub
 	Private Sub VU_DblClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles VU.DblClick
-		VirRaiseEvent(ImaskVu, IdataVu, 2, "DblClick", CStr(VU.Tag), 105)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_DBLCLICK, "DblClick", CStr(VU.Tag), 105)
 	End Sub
 	Private Sub VUALT_DblClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles VUALT.DblClick
-		VirRaiseEvent(ImaskAlt, IdataAlt, 2, "DblClick", CStr(VUALT.Tag), 106)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_DBLCLICK, "DblClick", CStr(VUALT.Tag), 106)
 	End Sub
 	Private Sub VU_MouseDownEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxLEADLib._DLeadEvents_MouseDownEvent) Handles VU.MouseDownEvent
-		VirRaiseEvent(ImaskVu, IdataVu, 4, "Down", CStr(VU.Tag), 107, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_MDOWN, "Down", CStr(VU.Tag), 107, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VUALT_MouseDownEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxLEADLib._DLeadEvents_MouseDownEvent) Handles VUALT.MouseDownEvent
-		VirRaiseEvent(ImaskAlt, IdataAlt, 4, "Down", CStr(VUALT.Tag), 108, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_MDOWN, "Down", CStr(VUALT.Tag), 108, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VU_MouseMoveEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxLEADLib._DLeadEvents_MouseMoveEvent) Handles VU.MouseMoveEvent
-		VirRaiseEvent(ImaskVu, IdataVu, 8, "Move", CStr(VU.Tag), 109, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_MMOVE, "Move", CStr(VU.Tag), 109, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VUALT_MouseMoveEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxLEADLib._DLeadEvents_MouseMoveEvent) Handles VUALT.MouseMoveEvent
-		VirRaiseEvent(ImaskAlt, IdataAlt, 8, "Move", CStr(VUALT.Tag), 110, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_MMOVE, "Move", CStr(VUALT.Tag), 110, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VU_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxLEADLib._DLeadEvents_MouseUpEvent) Handles VU.MouseUpEvent
-		VirRaiseEvent(ImaskVu, IdataVu, 16, "Up", CStr(VU.Tag), 111, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_MUP, "Up", CStr(VU.Tag), 111, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VUALT_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxLEADLib._DLeadEvents_MouseUpEvent) Handles VUALT.MouseUpEvent
-		VirRaiseEvent(ImaskAlt, IdataAlt, 16, "Up", CStr(VUALT.Tag), 112, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
+		VirRaiseEvent(ImaskAlt, IdataAlt, VUMASK_MUP, "Up", CStr(VUALT.Tag), 112, eventArgs.button, eventArgs.shift, eventArgs.x, eventArgs.y)
 	End Sub
 	Private Sub VU_PaintEvent(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles VU.PaintEvent
 		VirRaiseEvent(ImaskVu, IdataVu, VUMASK_PAINT, "Paint", CStr(VU.Tag), 113)
