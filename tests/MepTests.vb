@@ -34,6 +34,11 @@ Public Class MepTests
         Return WaitFor(Function() Robot.MepDist.MepStack.Count = 0 AndAlso Not Robot.ErrorManager.Interpreting AndAlso Program.Fire.GetValue(name) = value)
     End Function
 
+    ''' <summary>Waits until the pump has run every queued event, so that a later test meets none of them.</summary>
+    Friend Shared Function Drained() As Boolean
+        Return WaitFor(Function() Robot.MepDist.MepStack.Count = 0)
+    End Function
+
     <Fact>
     Public Sub ScriptOpensPresUsesItsHubAndThePumpRunsItsEventsInOrder()
         Assert.Equal({"0", "1", "two", "uno", "2"}, Results(OpenPres &

@@ -8,6 +8,12 @@ Public Class StdPresTests
 
     Private Const ClosePres As String = " 'Pres' Mep.End '' with"
 
+    ''' <summary>Closes the window once the pump has run the events it raised.</summary>
+    Private Shared Sub CloseAfterItsEvents()
+        Assert.True(MepTests.Drained())
+        Results(ClosePres)
+    End Sub
+
     <Fact>
     Public Sub FindValuesMembersAndRemoveShiftTheIndexes()
         Assert.Equal({"2", "1", "-1", "red", "2", "2", "1", "0", "1", "c", "0"}, Results(MepTests.OpenPres &
@@ -45,7 +51,7 @@ Public Class StdPresTests
         Assert.Equal("2", Results("X._Drags")(1))
         Assert.Empty(Results("2 X.Level"))
         Assert.Same(OnUi(Function() frm.trNodes.LevelDefs.Item(2)), frm.Lever)
-        Results(ClosePres)
+        CloseAfterItsEvents()
     End Sub
 
     <Fact>
@@ -61,7 +67,7 @@ Public Class StdPresTests
                  box.GetType().GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(box, {New KeyPressEventArgs(ChrW(13))})
              End Sub)
         Assert.Equal({"A", "A"}, Results("X._Edits"))
-        Results(ClosePres)
+        CloseAfterItsEvents()
     End Sub
 
     <Fact>
@@ -80,7 +86,7 @@ Public Class StdPresTests
         MepTests.Click(frm, 0)
         Assert.True(MepTests.Pumped("clicks", "1"))
         Assert.False(bypass("X.Off X.On"))
-        Results(ClosePres)
+        CloseAfterItsEvents()
     End Sub
 
 End Class

@@ -48,6 +48,7 @@ Public Class ViewTests
                                                 GetType(Control).GetMethod("OnMouseMove", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v.VLST, {New MouseEventArgs(MouseButtons.Left, 0, 4, 4, 0)})
                                                 Return CStr(Robot.MepDist.MepStack.Idx(Robot.MepDist.MepStack.Count))
                                             End Function))
+        Assert.True(MepTests.Drained())
         Results("'Look' Mep.End 'pic' Mep./")
         Assert.True(OnUi(Function() v.IsDisposed))
     End Sub
